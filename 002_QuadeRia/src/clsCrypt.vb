@@ -1,0 +1,3 @@
+Public Class clsCrypt
+
+End Class

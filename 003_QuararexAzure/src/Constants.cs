@@ -1,0 +1,7 @@
+namespace Quararex.Azure
+{
+    public static class Constants
+    {
+        public static string ApplicationURL = @"https://mobilebackend.example";
+    }
+}
