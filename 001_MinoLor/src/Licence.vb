@@ -13,8 +13,6 @@ Imports MinoLor.MobileToWeb
 '''     Stellt Funktion zur Schlüsselerzeugung und Validierung bereit
 ''' </summary>
 ''' <remarks></remarks>
-<Guid("3BE52329-85C2-4594-B7FA-E55D0400385B")>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass("3BE52329-85C2-4594-B7FA-E55D0400385B")>
 <ComVisible(True)>
 <ProgId("MinoLor.Licence")>

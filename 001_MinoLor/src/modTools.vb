@@ -93,7 +93,7 @@ Public Module modTools
             If NetworkInterface.GetIsNetworkAvailable Then
                 Using client As WebClient = New WebClient()
 
-                    Using stream As Stream = client.OpenRead("https://appservice.example/")
+                    Using stream As Stream = client.OpenRead(If(System.Configuration.ConfigurationManager.AppSettings("AppServiceUrl"), "https://appservice.example/"))
                         ' A response that opens counts as reachable. An HTTP error status raises
                         ' WebException and gives False. Other exceptions reach the caller.
                         Return True
