@@ -122,6 +122,9 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
                     Throw New COMException("The Microsoft Access database engine could not find the object '" & Name & "'.")
                 End If
             End Using
+            Dim stored As String = Nothing
+            AccessFile.LinkedTables(_db.Connection.Inner).TryGetValue(Name, stored)
+            If stored = Connect Then Return
             Using cmd = _db.Connection.Inner.CreateCommand()
                 cmd.CommandText = "UPDATE main.MSysObjects SET Connect = ? WHERE Name = ? COLLATE NOCASE"
                 cmd.Parameters.Add(New SqliteParameter() With {.Value = Connect})
