@@ -390,7 +390,7 @@ namespace SyteLix
                         remoteEntity.Date = dtDate;
                         if (remoteEntity.ContactClientId != fiArtist)
                         {
-                            remoteEntity.ContactId = (await ContactManager.DefaultManager.GetContactByClienIdAsync(fiArtist.Value)).Id;
+                            remoteEntity.ContactId = (await ContactManager.DefaultManager.GetContactByClienIdAsync(fiArtist.Value))?.Id;
                             remoteEntity.ContactClientId = fiArtist;
                         }
                         remoteEntity.DateOfCreation = dtDateOfCreation;

@@ -1,0 +1,145 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Threading.Tasks;
+using Microsoft.WindowsAzure.MobileServices;
+using MinoLor.Data;
+using MinoLor.Data.Backend;
+using Mono.Data.Sqlite;
+using Quararex.Azure;
+using SyteLix;
+using Xunit;
+
+namespace SyteLix.Tests
+{
+    public class SyncTests
+    {
+        static readonly string DataFolder = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_QuadeRia", "src", "Data"));
+        readonly string folder = Path.Combine(Path.GetTempPath(), "SyteLix.Tests", Guid.NewGuid().ToString("N"));
+        readonly string backend, local;
+        readonly string userKey = "4711";
+
+        class Recorder : IProgress<int>
+        {
+            public readonly List<int> Values = new List<int>();
+            public void Report(int value) => Values.Add(value);
+        }
+
+        static string MakeDb(string file, string script)
+        {
+            using (var connection = new SqliteConnection("Data Source=" + file + ";Version=3;"))
+            {
+                connection.Open();
+                using (var cmd = connection.CreateCommand())
+                {
+                    cmd.CommandText = File.ReadAllText(Path.Combine(DataFolder, script + ".sql"));
+                    cmd.ExecuteNonQuery();
+                }
+            }
+            return file;
+        }
+
+        public SyncTests()
+        {
+            Directory.CreateDirectory(Path.Combine(folder, "HyperlinkBase", "Temp"));
+            MobileServiceClient.StoreRoot = Path.Combine(folder, "cloud");
+            backend = MakeDb(Path.Combine(folder, "quararexb.accdb"), "backend");
+            local = MakeDb(Path.Combine(folder, "quararexlocal.accdb"), "local");
+            DataUtility.SetBackendGUID(backend, "backend-guid");
+
+            var thumbnail = Path.Combine(folder, "photo.jpg");
+            File.WriteAllBytes(thumbnail, new byte[] { 9, 8, 7 });
+            using (var dm = new DataManager(backend))
+            {
+                var contact = dm.InsertContact(new Dictionary<string, object> { { "dtForename", "Ada" }, { "dtSurname", "Lovelace" } });
+                var work = dm.InsertWork(new Dictionary<string, object> { { "dtTitle", "Bild" }, { "fiArtist", contact }, { "dtWidth", 40m } });
+                dm.InsertWork(new Dictionary<string, object> { { "dtTitle", "Ohne Künstler" } });
+                var document = dm.InsertDocument(work, new Dictionary<string, object> { { "dtHyperlink", "\\Work\\1\\photo.jpg" } });
+                dm.SaveThumbnailInDocument(document, thumbnail);
+                DataUtility.ExecuteInsertUpdate(backend, "INSERT INTO tblHangingPlan (dtDescription, dtWallWidth) VALUES ('Wand', 500)");
+                dm.InsertHangingPlanItem(1, document, new Dictionary<string, object> { { "dtPosX", 10 } });
+            }
+        }
+
+        async Task SyncAll(Sync sync, IProgress<int> progress = null, CancellationToken ct = default(CancellationToken))
+        {
+            await sync.SyncContactsAsync(progress, ct);
+            await sync.SyncWorksAsync(progress, ct);
+            await sync.SyncDocumentsAsync(progress, ct);
+            await sync.SyncHangingPlansAsync(progress, ct);
+            await sync.SyncHangingPlanItemsAsync(progress, ct);
+            await sync.UpdateLastSync();
+        }
+
+        [Fact]
+        public async Task LocalRowsReachTheCloudAndTheDocumentsFileBlobStorage()
+        {
+            var sync = new Sync(userKey, backend, local);
+            await SyncAll(sync);
+
+            Assert.Equal("Lovelace", (await ContactManager.DefaultManager.GetAllContactsAsync()).Single().Surname);
+            var works = await WorkManager.DefaultManager.GetAllWorksAsync();
+            Assert.Equal(new[] { "Bild", "Ohne Künstler" }, works.OrderBy(w => w.ClientId).Select(w => w.Title));
+            Assert.Equal(40, works.Single(w => w.ClientId == 1).Width);
+            var document = (await DocumentManager.DefaultManager.GetAllDocumentsAsync()).Single();
+            Assert.Equal(works.Single(w => w.ClientId == 1).Id, document.WorkId);
+            Assert.Equal(500, (await HangingPlanManager.DefaultManager.GetAllHangingPlansAsync()).Single().WallWidth);
+            Assert.Equal(document.Id, (await HangingPlanItemManager.DefaultManager.GetAllHangingPlanItemsAsync()).Single().DocumentId);
+
+            var download = Path.Combine(folder, "download.jpg");
+            await sync.CloudStorage.DownloadBlobFromContainerAsync(userKey, Path.Combine("backend-guid", "Work\\1\\photo.jpg"), download, CancellationToken.None);
+            Assert.Equal(new byte[] { 9, 8, 7 }, File.ReadAllBytes(download));
+        }
+
+        [Fact]
+        public async Task CloudChangesReachTheBackend()
+        {
+            var sync = new Sync(userKey, backend, local);
+            await SyncAll(sync);
+            var contacts = ContactManager.DefaultManager;
+            var newContact = new Contact { Forename = "Grace", Surname = "Hopper" };
+            await contacts.SaveTaskAsync(newContact);
+            var ada = (await contacts.GetAllContactsAsync()).Single(c => c.ClientId == 1);
+            ada.Surname = "King";
+            await contacts.SaveTaskAsync(ada);
+            DataUtility.ExecuteInsertUpdate(backend, "DELETE FROM tblWork WHERE ID = 2");
+
+            await SyncAll(sync);
+
+            var rows = DataUtility.ExecuteSelect(backend, "SELECT ID, dtSurname FROM tblContact ORDER BY ID");
+            Assert.Equal(new[] { "King", "Hopper" }, rows.Rows.Cast<System.Data.DataRow>().Select(r => r["dtSurname"]));
+            Assert.Equal(2, (await contacts.GetContactAsync(newContact.Id)).ClientId);
+            Assert.Equal(new[] { 1 }, (await WorkManager.DefaultManager.GetAllWorksAsync()).Select(w => w.ClientId));
+        }
+
+        [Fact]
+        public async Task LastSyncTimesAreStoredAndReadBack()
+        {
+            var sync = new Sync(userKey, backend, local);
+            Assert.Equal(DateTime.MinValue, sync.LastSyncWorksLocalToRemote);
+            var before = DateTime.UtcNow.AddSeconds(-1);
+            await SyncAll(sync);
+            var again = new Sync(userKey, backend, local);
+            Assert.InRange(again.LastSyncWorksLocalToRemote, before, DateTime.UtcNow.AddSeconds(2));
+            Assert.InRange(again.LastSyncContactsRemoteToLocal, before, DateTime.UtcNow.AddSeconds(2));
+            Assert.InRange(again.LastSync, before, DateTime.UtcNow.AddSeconds(2));
+        }
+
+        [Fact]
+        public async Task ProgressEndsAtHundredAndCancellationStopsAStep()
+        {
+            var sync = new Sync(userKey, backend, local);
+            var progress = new Recorder();
+            await sync.SyncContactsAsync(progress, CancellationToken.None);
+            Assert.Equal(100, progress.Values.Last());
+
+            DataUtility.ExecuteInsertUpdate(backend, "UPDATE tblWork SET dtTitle = 'geändert'");
+            var cancelled = new CancellationTokenSource();
+            cancelled.Cancel();
+            await Assert.ThrowsAnyAsync<OperationCanceledException>(() => sync.SyncWorksAsync(null, cancelled.Token));
+            Assert.Empty(await WorkManager.DefaultManager.GetAllWorksAsync());
+        }
+    }
+}
