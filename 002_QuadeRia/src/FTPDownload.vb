@@ -76,7 +76,7 @@ Description("This event is fired if the download has been cancelled.")> _
                     ' remote, local
                     ftpRes = _myFtpClient.DownloadFile(_myFtpClient.ContentPath, ftpContent(i).FileName, DownloadPath, _bw, ftpContent(i).Size)
 
-                    If ftpRes = FTPDownloadFileStatus.OK Then
+                    If ftpRes = FTPDownloadFileStatus.Success Then
                         Exit For
                     ElseIf ftpRes = FTPDownloadFileStatus.Cancelled Then
                         e.Cancel = True

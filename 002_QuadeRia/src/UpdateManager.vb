@@ -54,7 +54,7 @@ Public Class UpdateManager
 
 			Dim ftpResult = DownloadUpdateIni()
 
-			If ftpResult = FtpClient.FTPDownloadFileStatus.Successful Then
+			If ftpResult = FtpClient.FTPDownloadFileStatus.Success Then
 				iniDownloadSuccessful = True
 			Else
 				iniDownloadSuccessful = False
