@@ -4,9 +4,9 @@ Public Class FormDownloadUpdate
     Dim contentPath As String
     Using dm As New MinoLor.Data.Frontend.DataManager(My.Settings.FrontendDb)
       If My.Settings.DevMode Then
-        contentPath = "ftp://ftp.jalnelin.de/dev"
+        contentPath = My.Settings.UpdateDownloadServerDev
       Else
-        contentPath = "ftp://ftp.jalnelin.de"
+        contentPath = My.Settings.UpdateDownloadServer
       End If
     End Using
     FtpDownload1.FTPContentPath = contentPath

@@ -28,9 +28,9 @@ Public Class UpdateManager
     Using frontendManager As New DataManager(My.Settings.FrontendDb)
 
 			If My.Settings.DevMode Then
-				ftpAdress = "ftp://ftp.updates.example/dev"
+				ftpAdress = My.Settings.UpdateIniServerDev
 			Else
-				ftpAdress = "ftp://ftp.updates.example"
+				ftpAdress = My.Settings.UpdateIniServer
 			End If
 
 		End Using

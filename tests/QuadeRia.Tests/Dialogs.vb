@@ -1,5 +1,5 @@
 ''' <summary>
-''' Answers the message boxes that the code under test shows, with their default button, and
+''' Answers the message boxes that the code under test shows, with OK, and
 ''' keeps their texts. Needs a display (the test command runs under Xvfb).
 ''' </summary>
 Friend Class Dialogs
@@ -14,7 +14,7 @@ Friend Class Dialogs
 
     Private Sub Tick(sender As Object, e As EventArgs) Handles _timer.Tick
         For Each form As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-            If form.Modal Then
+            If form.Modal AndAlso form.GetType().Name.Contains("MessageBox") Then
                 ' Mono's message box draws its text itself and keeps it in a private field.
                 Dim fields = form.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
                 Texts.Add(String.Join(" ", fields.Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(form))))

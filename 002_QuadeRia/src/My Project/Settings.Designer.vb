@@ -126,6 +126,38 @@ Namespace My
             End Set
         End Property
 
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("ftp://ftp.updates.example")>
+        Public ReadOnly Property UpdateIniServer() As String
+            Get
+                Return CType(Me("UpdateIniServer"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("ftp://ftp.updates.example/dev")>
+        Public ReadOnly Property UpdateIniServerDev() As String
+            Get
+                Return CType(Me("UpdateIniServerDev"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("ftp://ftp.jalnelin.de")>
+        Public ReadOnly Property UpdateDownloadServer() As String
+            Get
+                Return CType(Me("UpdateDownloadServer"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("ftp://ftp.jalnelin.de/dev")>
+        Public ReadOnly Property UpdateDownloadServerDev() As String
+            Get
+                Return CType(Me("UpdateDownloadServerDev"), String)
+            End Get
+        End Property
+
     End Class
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
