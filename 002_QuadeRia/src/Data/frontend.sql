@@ -16,7 +16,7 @@ INSERT INTO MSysObjects (Name, Connect) VALUES
   ('z_tblReportField', ';DATABASE=C:\quararex\Backend\quararexb.accdb'),
   ('z_tblPathToOfficeTemplate', ';DATABASE=C:\quararex\Backend\quararexb.accdb');
 CREATE TABLE z_tblOptions_quararex (ID INTEGER PRIMARY KEY AUTOINCREMENT, Optionname TEXT(255), Optionvalue MEMO);
-INSERT INTO z_tblOptions_quararex (Optionname, Optionvalue) VALUES ('Licence', '0'), ('WwwVersionINI', ''), ('WwwVersionINIDev', '');
+INSERT INTO z_tblOptions_quararex (Optionname, Optionvalue) VALUES ('Licence', '0'), ('WwwVersionINI', 'kFqODVJVkZcayH1B1BVLky0wfcrmlwq4IXmdS5ROz9te7ydKIHXTDK7lMtSXzHam'), ('WwwVersionINIDev', 'nrmkhC/Nb0GrniVIW04GRoT/LwZedu+DoY7HPbIuataSkFHUbHK6ZkvCyATwauwS');
 CREATE TABLE z_tblVersionFE (ID INTEGER PRIMARY KEY AUTOINCREMENT, dtVersion TEXT(255));
 INSERT INTO z_tblVersionFE (dtVersion) VALUES ('1.012');
 CREATE TABLE z_tblVersionen (ID INTEGER PRIMARY KEY AUTOINCREMENT, AlteVersion TEXT(255), NeueVersion TEXT(255), Beschreibung MEMO);
