@@ -6,7 +6,7 @@ Usage: /usr/bin/python3 ftpserver.py FOLDER [PORT]   (port 2121 by default)
 import sys
 
 from pyftpdlib.authorizers import DummyAuthorizer
-from pyftpdlib.handlers import FTPHandler
+from pyftpdlib.handlers import FTPHandler, ThrottledDTPHandler
 from pyftpdlib.servers import FTPServer
 
 
@@ -20,7 +20,13 @@ class Handler(FTPHandler):
             self._current_type = mode
 
 
+class Transfer(ThrottledDTPHandler):
+    # Sends at most 1 MB a second, about as fast as an update server over the Internet.
+    write_limit = 1024 * 1024
+
+
 authorizer = DummyAuthorizer()
 authorizer.add_user("<FTP_USERNAME>", "<FTP_PASSWORD>", sys.argv[1], perm="elradfmwMT")
 Handler.authorizer = authorizer
+Handler.dtp_handler = Transfer
 FTPServer(("127.0.0.1", int(sys.argv[2]) if len(sys.argv) > 2 else 2121), Handler).serve_forever()
