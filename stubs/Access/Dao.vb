@@ -101,11 +101,13 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
 
     Public Class TableDef
         Private ReadOnly _db As Database
+        Private _storedConnect As String
 
         Friend Sub New(db As Database, name As String, connect As String)
             _db = db
             Me.Name = name
             Me.Connect = connect
+            _storedConnect = connect
         End Sub
 
         Public ReadOnly Property Name As String
@@ -122,15 +124,14 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
                     Throw New COMException("The Microsoft Access database engine could not find the object '" & Name & "'.")
                 End If
             End Using
-            Dim stored As String = Nothing
-            AccessFile.LinkedTables(_db.Connection.Inner).TryGetValue(Name, stored)
-            If stored = Connect Then Return
+            If _storedConnect = Connect Then Return
             Using cmd = _db.Connection.Inner.CreateCommand()
                 cmd.CommandText = "UPDATE main.MSysObjects SET Connect = ? WHERE Name = ? COLLATE NOCASE"
                 cmd.Parameters.Add(New SqliteParameter() With {.Value = Connect})
                 cmd.Parameters.Add(New SqliteParameter() With {.Value = Name})
                 cmd.ExecuteNonQuery()
             End Using
+            _storedConnect = Connect
         End Sub
 
         Public ReadOnly Property Fields As Fields
