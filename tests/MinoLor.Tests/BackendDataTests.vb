@@ -54,7 +54,7 @@ Public Class BackendDataTests
             Dim workId = dm.InsertWork(Fields("dtTitle", "Alt"))
             Dim docId = dm.InsertDocument(workId, Fields("dtDescription", "Alt"))
             Dim contactId = dm.InsertContact(Fields("dtForename", "Ada", "dtSurname", "Alt"))
-            DataUtility.ExecuteInsertUpdate(_backend, "INSERT INTO tblHangingPlan (dtDescription) VALUES ('Alt')")
+            Scalar(_backend, "INSERT INTO tblHangingPlan (dtDescription) VALUES (?)", "Alt")
             Dim itemId = dm.InsertHangingPlanItem(1, docId, Fields("dtNote", "Alt", "dtPosX", 5))
 
             dm.UpdateWork(workId, Fields("dtTitle", "Neu", "dtDepth", 2.5D))
@@ -101,9 +101,10 @@ Public Class BackendDataTests
         Assert.Equal("{guid}", DataUtility.GetBackendGUID(_backend))
         Assert.Equal("C:\alt\quararexb.accdb", DataUtility.GetBackendLastPath(_backend))
 
-        Assert.Equal(2, DataUtility.ExecuteInsertUpdate(_backend, "INSERT INTO tblContact (dtForename) SELECT 'A' UNION SELECT 'B'"))
-        Dim table = DataUtility.ExecuteSelect(_backend, "SELECT ID, dtForename FROM tblContact ORDER BY dtForename")
-        Assert.Equal({"A", "B"}, table.AsEnumerable().Select(Function(r) r.Field(Of String)("dtForename")))
+        Scalar(_backend, "INSERT INTO tblContact (dtForename) VALUES (?), (?)", "A", "B")
+        Assert.Equal(2, DataUtility.ExecuteInsertUpdate(_backend, "UPDATE tblContact SET dtSurname = dtForename"))
+        Dim table = DataUtility.ExecuteSelect(_backend, "SELECT ID, dtSurname FROM tblContact ORDER BY dtSurname")
+        Assert.Equal({"A", "B"}, table.AsEnumerable().Select(Function(r) r.Field(Of String)("dtSurname")))
         Assert.ThrowsAny(Of Exception)(Function() DataUtility.ExecuteSelect(_backend, "SELECT * FROM tblMissing"))
         Assert.Throws(Of FileNotFoundException)(Function() DataUtility.GetBackendVersion(Path.Combine(_folder, "missing.accdb")))
     End Sub

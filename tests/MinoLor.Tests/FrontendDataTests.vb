@@ -34,10 +34,11 @@ Public Class FrontendDataTests
 
     <Fact>
     Public Sub UpdateVersionRunsTheStepsLogsThemAndWritesTheNewVersion()
-        Scalar(_backend, "UPDATE z_tblVersionBE SET Version = '1.011'")
-        Scalar(_frontend, "INSERT INTO z_tblVersionUpdates (VersionID, ReihenfolgeID, DML, SQLAnweisung, ReconnectTabelle, Tabellenname) VALUES " &
-               "(1, 1, 0, 'ALTER TABLE tblWork ADD COLUMN dtNew TEXT(50)', 1, 'tblWork'), (1, 2, 0, 'ALTER TABLE tblMissing ADD COLUMN x INT', 0, NULL), " &
-               "(1, 3, 1, 'INSERT INTO tblWork (dtTitle, dtNew) VALUES (''aus Update'', ''neu'')', 0, NULL)")
+        Scalar(_backend, "UPDATE z_tblVersionBE SET Version = ?", "1.011")
+        Const insertStep = "INSERT INTO z_tblVersionUpdates (VersionID, ReihenfolgeID, DML, SQLAnweisung, ReconnectTabelle, Tabellenname) VALUES (?, ?, ?, ?, ?, ?)"
+        Scalar(_frontend, insertStep, 1, 1, 0, "ALTER TABLE tblWork ADD COLUMN dtNew TEXT(50)", 1, "tblWork")
+        Scalar(_frontend, insertStep, 1, 2, 0, "ALTER TABLE tblMissing ADD COLUMN x INT", 0, DBNull.Value)
+        Scalar(_frontend, insertStep, 1, 3, 1, "INSERT INTO tblWork (dtTitle, dtNew) VALUES ('aus Update', 'neu')", 0, DBNull.Value)
         Using dm As New DataManager(_frontend)
             dm.LinkBackend(_backend)
             Assert.True(dm.BackendUpdateIsAvailable(_backend))
@@ -56,8 +57,9 @@ Public Class FrontendDataTests
 
     <Fact>
     Public Sub ReportDataIsCopiedOnce()
-        Scalar(_frontend, "INSERT INTO z_tblReport1 (id, dtName) VALUES (5, 'Liste'); INSERT INTO z_tblReportField1 (fiReport, dtQueryName, dtFieldName) VALUES (5, 'q', 'f'), (1005, 'q', 'g');" &
-               "INSERT INTO z_tblPathToOfficeTemplate1 (dtObject, dtPath) VALUES ('rpt', 'Vorlagen\rpt.docx')")
+        Scalar(_frontend, "INSERT INTO z_tblReport1 (id, dtName) VALUES (?, ?)", 5, "Liste")
+        Scalar(_frontend, "INSERT INTO z_tblReportField1 (fiReport, dtQueryName, dtFieldName) VALUES (?, ?, ?), (?, ?, ?)", 5, "q", "f", 1005, "q", "g")
+        Scalar(_frontend, "INSERT INTO z_tblPathToOfficeTemplate1 (dtObject, dtPath) VALUES (?, ?)", "rpt", "Vorlagen\rpt.docx")
         Using dm As New DataManager(_frontend)
             dm.LinkBackend(_backend)
             dm.UpdateReportData()

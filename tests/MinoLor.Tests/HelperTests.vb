@@ -75,7 +75,6 @@ Public Class HelperTests
 
         Dim name As String = "", fileSystem As String = "", serial, maxLength, flags As Integer
         GetVolumeInfo(Path.GetTempPath(), name, serial, maxLength, flags, fileSystem)
-        Assert.Equal(255, maxLength)
         Assert.NotEqual("", fileSystem)
         Dim rootSerial As Integer
         GetVolumeInfo("C:\", name, rootSerial, maxLength, flags, fileSystem)

@@ -3,7 +3,7 @@ Imports MinoLor.Data.Local
 Public Class LicenceTests
     Implements IDisposable
     ' A key for serial number 123456 (not this machine's): a permanent licence with updates until
-    ' 31.12.2029, edition 3 (Sammler) with module 16. This machine reads it as a demo key.
+    ' 31.12.2029, edition 3 (Sammler) with module 16. How a machine reads its edition depends on its serial.
     Private Const PermanentKey As String = "22F61F-1E240-13BDC00-1969B45B"
     Private ReadOnly _licence As New Licence()
     Private ReadOnly _culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -17,11 +17,14 @@ Public Class LicenceTests
         Threading.Thread.CurrentThread.CurrentCulture = _culture
     End Sub
 
-    ''' <summary>A key of edition 3 as this machine reads it, but for another serial number.</summary>
-    Private Function KeyForAnotherSerial(versionInterval As String) As String
+    ''' <summary>
+    ''' A key of the edition as this machine reads it, but for another serial number. Its parts are
+    ''' padded with zeros to the lengths of PermanentKey's, so that the key's length is the same on every machine.
+    ''' </summary>
+    Private Function KeyForAnotherSerial(versionInterval As String, Optional edition As Integer = 3) As String
         Dim serial = _licence.GetQuararexSerialNumber()
-        Dim edition = Hex(CLng(Format(_licence.DigitSum(serial) * 10 - 3, "000") & "00160")).Replace("E", "I")
-        Return versionInterval & "-" & Hex(serial + 1).Replace("B", "W") & "-" & edition & "-1969B45B"
+        Dim editionPart = Hex(CLng(Format(_licence.DigitSum(serial) * 10 - edition, "000") & "00160")).PadLeft(7, "0"c).Replace("E", "I")
+        Return versionInterval & "-" & Hex(serial + 1).PadLeft(5, "0"c).Replace("B", "W") & "-" & editionPart & "-1969B45B"
     End Function
 
     <Fact>
@@ -67,7 +70,7 @@ Public Class LicenceTests
         Assert.Equal(#12/31/2029#, _licence.GetUpdateExpirationDateFromKey(PermanentKey))
         Assert.True(_licence.IsUpdatePermitted(KeyForAnotherSerial("22F61F")))
         Assert.False(_licence.IsUpdatePermitted(KeyForAnotherSerial("219225")))
-        Assert.False(_licence.IsUpdatePermitted(PermanentKey))
+        Assert.False(_licence.IsUpdatePermitted(KeyForAnotherSerial("22F61F", Enumerations.QuararexEdition.Demo)))
         Assert.False(_licence.IsUpdatePermitted("0"))
     End Sub
 

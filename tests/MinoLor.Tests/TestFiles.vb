@@ -13,23 +13,21 @@ Friend Module TestFiles
         Return folder
     End Function
 
-    ''' <summary>Makes an Access file from a shipped script (backend, frontend, local) and more SQL.</summary>
-    Friend Function MakeDb(file As String, script As String, Optional moreSql As String = "") As String
-        Using connection As New SqliteConnection("Data Source=" & file & ";Version=3;")
-            connection.Open()
-            Using cmd = connection.CreateCommand()
-                cmd.CommandText = IO.File.ReadAllText(Path.Combine(DataFolder, script & ".sql")) & moreSql
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+    ''' <summary>Makes an Access file from a shipped script (backend, frontend, local).</summary>
+    Friend Function MakeDb(file As String, script As String) As String
+        Scalar(file, IO.File.ReadAllText(Path.Combine(DataFolder, script & ".sql")))
         Return file
     End Function
 
-    Friend Function Scalar(file As String, sql As String) As Object
+    ''' <summary>Runs SQL on the file itself, each ? taking the next value, and answers the first column of the first row.</summary>
+    Friend Function Scalar(file As String, sql As String, ParamArray values() As Object) As Object
         Using connection As New SqliteConnection("Data Source=" & file & ";Version=3;")
             connection.Open()
             Using cmd = connection.CreateCommand()
                 cmd.CommandText = sql
+                For Each value In values
+                    cmd.Parameters.Add(New SqliteParameter With {.Value = value})
+                Next
                 Return cmd.ExecuteScalar()
             End Using
         End Using

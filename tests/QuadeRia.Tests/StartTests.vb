@@ -40,8 +40,9 @@ Public Class StartTests
     <Fact>
     Public Sub LinkedOutdatedBackendIsUpdatedAndRelinked()
         Dim frontend = MakeDb(Path.Combine(_folder, "quararexwv.jalnelin"), "frontend")
-        Dim backend = MakeDb(Path.Combine(_folder, "quararexb.accdb"), "backend", "UPDATE z_tblVersionBE SET Version = '1.011';")
-        Scalar(frontend, "UPDATE MSysObjects SET Connect = ';DATABASE=" & backend & "'")
+        Dim backend = MakeDb(Path.Combine(_folder, "quararexb.accdb"), "backend")
+        Scalar(backend, "UPDATE z_tblVersionBE SET Version = ?", "1.011")
+        Scalar(frontend, "UPDATE MSysObjects SET Connect = ?", ";DATABASE=" & backend)
         MySettings.Default.FrontendDb = frontend
 
         Using dialogs As New Dialogs()

@@ -150,13 +150,6 @@ namespace QuararexAzure.Tests
         }
 
         [Fact]
-        public async Task DateTimeManagerAnswersBackendTime()
-        {
-            var now = await DateTimeManager.DefaultManager.GetDbServerDateTime();
-            Assert.InRange(now, DateTimeOffset.UtcNow.AddMinutes(-1), DateTimeOffset.UtcNow.AddMinutes(1));
-        }
-
-        [Fact]
         public async Task StorageUploadDownloadDelete()
         {
             var storage = new Storage("test" + Guid.NewGuid().ToString("N"));

@@ -29,16 +29,24 @@ namespace SyteLix.Tests
 
         static string MakeDb(string file, string script)
         {
+            Execute(file, File.ReadAllText(Path.Combine(DataFolder, script + ".sql")));
+            return file;
+        }
+
+        // Runs SQL on the file itself, each ? taking the next value.
+        static void Execute(string file, string sql, params object[] values)
+        {
             using (var connection = new SqliteConnection("Data Source=" + file + ";Version=3;"))
             {
                 connection.Open();
                 using (var cmd = connection.CreateCommand())
                 {
-                    cmd.CommandText = File.ReadAllText(Path.Combine(DataFolder, script + ".sql"));
+                    cmd.CommandText = sql;
+                    foreach (var value in values)
+                        cmd.Parameters.Add(new SqliteParameter { Value = value });
                     cmd.ExecuteNonQuery();
                 }
             }
-            return file;
         }
 
         public SyncTests()
@@ -58,7 +66,7 @@ namespace SyteLix.Tests
                 dm.InsertWork(new Dictionary<string, object> { { "dtTitle", "Ohne Künstler" } });
                 var document = dm.InsertDocument(work, new Dictionary<string, object> { { "dtHyperlink", "\\Work\\1\\photo.jpg" } });
                 dm.SaveThumbnailInDocument(document, thumbnail);
-                DataUtility.ExecuteInsertUpdate(backend, "INSERT INTO tblHangingPlan (dtDescription, dtWallWidth) VALUES ('Wand', 500)");
+                Execute(backend, "INSERT INTO tblHangingPlan (dtDescription, dtWallWidth) VALUES (?, ?)", "Wand", 500);
                 dm.InsertHangingPlanItem(1, document, new Dictionary<string, object> { { "dtPosX", 10 } });
             }
         }
@@ -104,7 +112,7 @@ namespace SyteLix.Tests
             var ada = (await contacts.GetAllContactsAsync()).Single(c => c.ClientId == 1);
             ada.Surname = "King";
             await contacts.SaveTaskAsync(ada);
-            DataUtility.ExecuteInsertUpdate(backend, "DELETE FROM tblWork WHERE ID = 2");
+            Execute(backend, "DELETE FROM tblWork WHERE ID = ?", 2);
 
             await SyncAll(sync);
 
@@ -135,7 +143,7 @@ namespace SyteLix.Tests
             await sync.SyncContactsAsync(progress, CancellationToken.None);
             Assert.Equal(100, progress.Values.Last());
 
-            DataUtility.ExecuteInsertUpdate(backend, "UPDATE tblWork SET dtTitle = 'geändert'");
+            Execute(backend, "UPDATE tblWork SET dtTitle = ?", "geändert");
             var cancelled = new CancellationTokenSource();
             cancelled.Cancel();
             await Assert.ThrowsAnyAsync<OperationCanceledException>(() => sync.SyncWorksAsync(null, cancelled.Token));
