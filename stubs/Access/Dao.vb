@@ -1,7 +1,9 @@
 ' Stand-in for the Access database engine's DAO library (Microsoft.Office.Interop.Access.Dao), a
 ' COM library that can't be had here. An Access file is a SQLite 3 file (see OleDb.vb); a linked
 ' table is a row of the front end's MSysObjects (Name, Connect), and an ATTACHMENT column holds one
-' attachment's bytes. Compiled into MinoLor where the OS is not Windows. Only the members the code calls.
+' attachment's bytes. The file name an attachment was loaded from is kept in the file's table
+' MSysAttachments (TableName, FieldName, RowId, FileName). Compiled into MinoLor where the OS is not
+' Windows. Only the members the code calls.
 Imports System.Collections
 Imports System.Data.OleDb
 Imports System.Runtime.InteropServices
@@ -20,6 +22,8 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
         dbAttachment = 101
     End Enum
 
+    ''' <summary>DAO's engine, with its CLSID: MinoLor's Data.Marshal finds it by that.</summary>
+    <Guid("CD7791B9-43FD-42C5-AE42-8DD2811F0419")>
     Public Class DBEngine
         Public Function OpenDatabase(name As String) As Database
             Return New Database(name)
@@ -65,7 +69,7 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
 
         Friend Sub New(db As Database)
             Using cmd = db.Connection.Inner.CreateCommand()
-                cmd.CommandText = "SELECT name FROM main.sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite%' AND name <> 'MSysObjects'"
+                cmd.CommandText = "SELECT name FROM main.sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite%' AND name NOT LIKE 'MSys%'"
                 Using reader = cmd.ExecuteReader()
                     While reader.Read()
                         _items.Add(New TableDef(db, reader.GetString(0), ""))
@@ -232,13 +236,17 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
             IO.File.WriteAllBytes(AccessFile.NormalizePath(fileName), CType(Value, Byte()))
         End Sub
 
+        ''' <summary>Loads an attachment's FileData; its FileName, the field after it, takes the file's name.</summary>
         Public Sub LoadFromFile(fileName As String)
             Value = IO.File.ReadAllBytes(AccessFile.NormalizePath(fileName))
+            Recordset.SetFieldValue(Ordinal + 1, IO.Path.GetFileName(AccessFile.NormalizePath(fileName)))
         End Sub
     End Class
 
     Public Class Recordset
         Private Shared ReadOnly SimpleSelect As New Regex("^\s*SELECT\s+(?<columns>.+?)\s+FROM\s+(?<table>\[[^\]]+\]|\w+)(?<rest>(\s+(WHERE|ORDER)\b.*)?\s*;?\s*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Private Shared ReadOnly AttachmentPart As New Regex("\[(?<field>\w+)\]\.(?<part>FileData|FileName)\b", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly LikePattern As New Regex("(?<=\bLIKE\s+')(?:[^']|'')*(?=')", RegexOptions.IgnoreCase)
 
         Private ReadOnly _columns As New List(Of String)
         Private ReadOnly _types As New List(Of String)
@@ -249,31 +257,52 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
         Private ReadOnly _table As String
         Private ReadOnly _parent As Recordset
         Private ReadOnly _parentOrdinal As Integer
+        Private ReadOnly _fileNames As New Dictionary(Of Integer, Object)
         Private _position As Integer
         Private _editing As Object()
 
-        ''' <summary>Reads the rows of a query; a query on one table keeps each row's rowid for Update.</summary>
+        ''' <summary>
+        ''' Reads the rows of a query; a query on one table keeps each row's rowid for Update, and can
+        ''' name an attachment's [field].FileData and [field].FileName. LIKE takes Access's * and ? wildcards.
+        ''' </summary>
         Friend Sub New(db As Database, sql As String)
             _db = db
-            Dim m = SimpleSelect.Match(sql)
+            Dim parameters As New List(Of Object)
+            Dim m = SimpleSelect.Match(LikePattern.Replace(sql, Function(p) p.Value.Replace("*"c, "%"c).Replace("?"c, "_"c)))
             If m.Success Then
                 _table = m.Groups("table").Value
-                sql = "SELECT rowid, " & m.Groups("columns").Value & " FROM " & _table & m.Groups("rest").Value
+                Dim hasNames = AccessFile.TableExists(db.Connection.Inner, "main", "MSysAttachments")
+                Dim part As MatchEvaluator =
+                    Function(f)
+                        Dim field = f.Groups("field").Value
+                        Dim name = If(f.Index < m.Groups("columns").Length, " AS [" & field & "." & f.Groups("part").Value & "]", "")
+                        If f.Groups("part").Value.ToUpperInvariant() = "FILEDATA" Then Return "[" & field & "]" & name
+                        If Not hasNames Then Return "NULL" & name
+                        parameters.AddRange({_table.Trim("["c, "]"c), field})
+                        Return "(SELECT FileName FROM main.MSysAttachments WHERE TableName = @table AND FieldName = @field AND RowId = " & _table & ".rowid)" & name
+                    End Function
+                sql = "SELECT rowid, " & AttachmentPart.Replace(m.Groups("columns").Value & " FROM " & _table & m.Groups("rest").Value, part)
             End If
-            Using cmd As New OleDbCommand(sql, db.Connection), reader = cmd.ExecuteReader()
-                Dim first = If(_table Is Nothing, 0, 1)
-                For i = first To reader.FieldCount - 1
-                    _columns.Add(reader.GetName(i))
-                    _types.Add(reader.GetDataTypeName(i).ToUpperInvariant())
+            Using cmd As New OleDbCommand(sql, db.Connection)
+                For Each value In parameters
+                    cmd.Parameters.Add(New OleDbParameter() With {.Value = value})
                 Next
-                While reader.Read()
-                    Dim row(_columns.Count - 1) As Object
-                    For i = 0 To _columns.Count - 1
-                        row(i) = reader.GetValue(i + first)
+                Using reader = cmd.ExecuteReader()
+                    Dim first = If(_table Is Nothing, 0, 1)
+                    For i = first To reader.FieldCount - 1
+                        _columns.Add(reader.GetName(i))
+                        ' An attachment's FileData is its bytes, not a recordset of attachments.
+                        _types.Add(If(reader.GetName(i).EndsWith(".FileData"), "ATTACHMENT_DATA", reader.GetDataTypeName(i).ToUpperInvariant()))
                     Next
-                    _rows.Add(row)
-                    _rowIds.Add(If(_table Is Nothing, Nothing, reader.GetValue(0)))
-                End While
+                    While reader.Read()
+                        Dim row(_columns.Count - 1) As Object
+                        For i = 0 To _columns.Count - 1
+                            row(i) = reader.GetValue(i + first)
+                        Next
+                        _rows.Add(row)
+                        _rowIds.Add(If(_table Is Nothing, Nothing, reader.GetValue(0)))
+                    End While
+                End Using
             End Using
         End Sub
 
@@ -319,6 +348,7 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
             If _editing Is Nothing Then Throw New COMException("Update or CancelUpdate without AddNew or Edit.")
             If _parent IsNot Nothing Then
                 _parent.SetFieldValue(_parentOrdinal, _editing(0))
+                _parent._fileNames(_parentOrdinal) = _editing(1)
             Else
                 If _table Is Nothing OrElse _rowIds(_position) Is Nothing Then Throw New COMException("Operation is not supported for this type of object.")
                 For i = 0 To _columns.Count - 1
@@ -330,9 +360,26 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
                         cmd.ExecuteNonQuery()
                     End Using
                 Next
+                For Each fileName In _fileNames
+                    StoreFileName(_columns(fileName.Key), fileName.Value)
+                Next
+                _fileNames.Clear()
             End If
             _rows(_position) = _editing
             _editing = Nothing
+        End Sub
+
+        ''' <summary>Keeps the name of the file that the current record's attachment in a field was loaded from.</summary>
+        Private Sub StoreFileName(field As String, fileName As Object)
+            Using cmd = _db.Connection.Inner.CreateCommand()
+                cmd.CommandText = "CREATE TABLE IF NOT EXISTS main.MSysAttachments (TableName TEXT COLLATE NOCASE, FieldName TEXT COLLATE NOCASE, RowId INTEGER, FileName TEXT, PRIMARY KEY (TableName, FieldName, RowId))"
+                cmd.ExecuteNonQuery()
+                cmd.CommandText = "INSERT OR REPLACE INTO main.MSysAttachments VALUES (?, ?, ?, ?)"
+                For Each value In {_table.Trim("["c, "]"c), field, _rowIds(_position), AccessFile.ToStorage(fileName)}
+                    cmd.Parameters.Add(New SqliteParameter() With {.Value = value})
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
         End Sub
 
         Public Sub Close()

@@ -93,6 +93,16 @@ Public Class BackendDataTests
     End Sub
 
     <Fact>
+    Public Sub CompactionKeepsTheDataAndReplacesALeftoverCopy()
+        Scalar(_backend, "INSERT INTO tblContact (dtForename) VALUES (?)", "Ada")
+        Dim leftover = Path.Combine(_folder, "quararexb-compacted.accdb")
+        File.WriteAllText(leftover, "von früher")
+        DataUtility.CompactDatabase(_backend)
+        Assert.Equal("Ada", Scalar(_backend, "SELECT dtForename FROM tblContact"))
+        Assert.False(File.Exists(leftover))
+    End Sub
+
+    <Fact>
     Public Sub DataUtilityReadsAndWritesTheBackendsVersionGuidAndPath()
         Assert.Equal("1.012", DataUtility.GetBackendVersion(_backend))
         Assert.Equal("", DataUtility.GetBackendGUID(_backend))

@@ -1,5 +1,6 @@
 Imports MinoLor.Data
 Imports MinoLor.Data.Frontend
+Imports Dao = Microsoft.Office.Interop.Access.Dao
 
 Public Class FrontendDataTests
     Private ReadOnly _folder As String = NewFolder()
@@ -75,5 +76,34 @@ Public Class FrontendDataTests
             Assert.Equal("", dm.GetBackendVersionDescriptionRange("1.012"))
             Assert.Throws(Of ArgumentException)(Function() dm.GetBackendVersionDescriptionRange("eins"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub MissingReportTemplatesAreRestoredFromTheirAttachments()
+        Dim templates = Path.Combine(_folder, "HyperlinkBase", "Vorlagen")
+        Directory.CreateDirectory(templates)
+        Dim source = Path.Combine(_folder, "brief.dotx")
+        File.WriteAllBytes(source, Enumerable.Range(1, 13).Select(Function(i) CByte(i)).ToArray())
+        File.WriteAllText(Path.Combine(templates, "eigen.dotx"), "eigen")
+        Scalar(_frontend, "INSERT INTO z_tblPathToOfficeTemplate1 (dtPath) VALUES (?)", "Vorlagen/brief.dotx")
+        ' The template is attached as Access does it, through DAO.
+        Dim db = New Dao.DBEngine().OpenDatabase(_frontend)
+        Dim row = db.OpenRecordset("SELECT dtTemplate FROM z_tblPathToOfficeTemplate1", Dao.RecordsetTypeEnum.dbOpenDynaset)
+        row.Edit()
+        Dim attachments As Dao.Recordset2 = row.Fields("dtTemplate").Value
+        attachments.AddNew()
+        attachments.Fields("FileData").LoadFromFile(source)
+        attachments.Update()
+        row.Update()
+        db.Close()
+        ' A template file that exists is kept, even with no attachment.
+        Scalar(_frontend, "INSERT INTO z_tblPathToOfficeTemplate1 (dtPath) VALUES (?)", "Vorlagen/eigen.dotx")
+
+        Using dm As New DataManager(_frontend)
+            dm.RestoreReportTemplatesAsync(Path.GetDirectoryName(templates)).Wait()
+        End Using
+        Assert.Equal(File.ReadAllBytes(source), File.ReadAllBytes(Path.Combine(templates, "brief.dotx")))
+        Assert.Equal("eigen", File.ReadAllText(Path.Combine(templates, "eigen.dotx")))
+        Assert.False(DataUtility.RestoreBLOB(_frontend, "z_tblPathToOfficeTemplate1", "dtTemplate", "ID", 1, Path.Combine(_folder, "x.pdf"), "*.pdf"))
     End Sub
 End Class
