@@ -77,4 +77,15 @@ Public Class StartTests
         File.Delete(ini)
         Assert.False(UpdateManager.UpdateAvailable(False))
     End Sub
+
+    <Fact>
+    Public Sub UserSettingsReadBackTheirValuesAfterASave()
+        MySettings.Default.Save()
+        Dim again As New MySettings()
+        Assert.Equal("quararex", again.AppName)
+        Assert.Equal("de-DE", again.Language)
+        Assert.Equal(30, again.BackendCompactIntervalDays)
+        Assert.Equal(Today, again.LastFrontendCompact)
+        Assert.Equal(MySettings.Default.DevMode, again.DevMode)
+    End Sub
 End Class
