@@ -13,7 +13,6 @@ Imports Mono.Data.Sqlite
 Namespace Global.Microsoft.Office.Interop.Access.Dao
 
     Public Enum RecordsetTypeEnum
-        dbOpenTable = 1
         dbOpenDynaset = 2
         dbOpenSnapshot = 4
     End Enum
@@ -89,12 +88,6 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
                     Return found
                 End If
                 Return _items(CInt(index))
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _items.Count
             End Get
         End Property
 
@@ -183,12 +176,6 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
                     Return found
                 End If
                 Return Items(CInt(index))
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
             End Get
         End Property
 

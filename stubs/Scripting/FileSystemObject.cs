@@ -18,9 +18,9 @@ namespace Scripting
                 var others = DriveInfo.GetDrives()
                     .Where(d => d.DriveType == System.IO.DriveType.Fixed && d.Name != "/")
                     .Select(d => d.Name).OrderBy(n => n);
-                var drives = new List<Drive> { new Drive("C", "/") };
+                var drives = new List<Drive> { new Drive("C") };
                 foreach (var mount in others.Take(23))
-                    drives.Add(new Drive(((char)('C' + drives.Count)).ToString(), mount));
+                    drives.Add(new Drive(((char)('C' + drives.Count)).ToString()));
                 return drives;
             }
         }
@@ -28,15 +28,13 @@ namespace Scripting
 
     public class Drive
     {
-        public Drive(string letter, string mountPoint)
+        public Drive(string letter)
         {
             DriveLetter = letter;
-            Path = mountPoint;
         }
 
         /// <summary>2: a fixed drive.</summary>
         public int DriveType => 2;
         public string DriveLetter { get; }
-        public string Path { get; }
     }
 }
