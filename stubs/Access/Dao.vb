@@ -255,7 +255,8 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
         Friend Sub New(db As Database, sql As String)
             _db = db
             Dim parameters As New List(Of Object)
-            Dim m = SimpleSelect.Match(LikePattern.Replace(sql, Function(p) p.Value.Replace("*"c, "%"c).Replace("?"c, "_"c)))
+            sql = LikePattern.Replace(sql, Function(p) p.Value.Replace("*"c, "%"c).Replace("?"c, "_"c))
+            Dim m = SimpleSelect.Match(sql)
             If m.Success Then
                 _table = m.Groups("table").Value
                 Dim hasNames = AccessFile.TableExists(db.Connection.Inner, "main", "MSysAttachments")
