@@ -259,13 +259,12 @@ Namespace Global.Microsoft.Office.Interop.Access.Dao
             Dim m = SimpleSelect.Match(sql)
             If m.Success Then
                 _table = m.Groups("table").Value
-                Dim hasNames = AccessFile.TableExists(db.Connection.Inner, "main", "MSysAttachments")
                 Dim part As MatchEvaluator =
                     Function(f)
                         Dim field = f.Groups("field").Value
                         Dim name = If(f.Index < m.Groups("columns").Length, " AS [" & field & "." & f.Groups("part").Value & "]", "")
                         If f.Groups("part").Value.ToUpperInvariant() = "FILEDATA" Then Return "[" & field & "]" & name
-                        If Not hasNames Then Return "NULL" & name
+                        If Not AccessFile.TableExists(db.Connection.Inner, "main", "MSysAttachments") Then Return "NULL" & name
                         parameters.AddRange({_table.Trim("["c, "]"c), field})
                         Return "(SELECT FileName FROM main.MSysAttachments WHERE TableName = @table AND FieldName = @field AND RowId = " & _table & ".rowid)" & name
                     End Function
