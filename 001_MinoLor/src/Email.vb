@@ -60,8 +60,9 @@ Public Class email
         Dim subkey As RegistryKey = writekey.OpenSubKey("InprocServer32", True)
 
 
-        ' And delete the CodeBase key, again not throwing if missing 
-        writekey.DeleteSubKey("CodeBase", False)
+        ' And delete the CodeBase value, again not throwing if missing 
+        subkey.DeleteValue("CodeBase", False)
+        subkey.Close()
 
         ' Finally close the main key
         writekey.Close()

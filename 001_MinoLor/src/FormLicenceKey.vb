@@ -193,9 +193,10 @@ Public Class FormLicenceKey
         k.DeleteSubKey("Control", False)
 
         ' Open CodeBase as writable
-        k.OpenSubKey("InprocServer32", True)
-        ' Delete the CodeBase key, but don't throw an exception if it does not exist
-        k.DeleteSubKey("CodeBase", False)
+        Dim inprocServerKey As RegistryKey = k.OpenSubKey("InprocServer32", True)
+        ' Delete the CodeBase value, but don't throw an exception if it does not exist
+        inprocServerKey.DeleteValue("CodeBase", False)
+        inprocServerKey.Close()
 
         ' Close the main key
         k.Close()

@@ -242,7 +242,9 @@ Public Class FtpClient
 		For i = 0 To files.Length - 1
 			data(i) = GetFtpFileData(files(i))
 		Next
-		Return data
+		' Leaves out the "." and ".." entries that some servers list, so no caller recurses
+		' into the same folder or its parent.
+		Return Array.FindAll(data, Function(d) d.FileName <> "." AndAlso d.FileName <> "..")
 	End Function
 #End Region
 
@@ -533,9 +535,9 @@ Public Class FtpClient
 				Continue Do
 			Catch ex As WebException
 				' An error after the target was opened and at least fileSize bytes arrived
-				' counts as a finished download. Otherwise the last attempt returns Failed and
-				' earlier attempts retry.
-				If (((openTargetStream = True) AndAlso (totalBytesRead >= fileSize))) Then
+				' counts as a finished download; with an unknown size (-1) it never does.
+				' Otherwise the last attempt returns Failed and earlier attempts retry.
+				If (((openTargetStream = True) AndAlso (fileSize <> -1) AndAlso (totalBytesRead >= fileSize))) Then
 					retryCount = _retrysNumber
 				Else
 					If retryCount = _retrysNumber Then
@@ -554,6 +556,9 @@ Public Class FtpClient
 
 					openTargetStream = False
 
+				ElseIf request IsNot Nothing Then
+					' Also when the target file could not be opened: this releases the connection.
+					request.Abort()
 				End If
 			End Try
 		Loop Until retryCount >= _retrysNumber 'Melakukan retry selama 3 kali
@@ -582,8 +587,7 @@ Public Class FtpClient
 	End Function
 
 	''' <summary>
-	''' Returns the length from the SIZE reply, or 0 after any exception, because the function
-	''' then ends without a Return.
+	''' Returns the length from the SIZE reply, or -1 (unknown) after any exception.
 	''' </summary>
 	Public Function GetFtpFileSize(filePath As String) As Long
 		Try
@@ -602,6 +606,7 @@ Public Class FtpClient
 			Return fileSize
 		Catch ex As Exception
 			Console.WriteLine(ex.Message)
+			Return -1
 		End Try
 	End Function
 
@@ -613,10 +618,10 @@ Public Class FtpClient
 	''' reported as AccessDanied.
 	''' </summary>
 	Public Function TestServerConnection() As FTPConnectionStatus
-		Dim reqFTP As FtpWebRequest
-		reqFTP = DirectCast(FtpWebRequest.Create(_serverUri), FtpWebRequest)
+		Dim reqFTP As FtpWebRequest = Nothing
 		Dim response As FtpWebResponse = Nothing
 		Try
+			reqFTP = DirectCast(FtpWebRequest.Create(_serverUri), FtpWebRequest)
 			reqFTP.Credentials = New NetworkCredential(_username, _password)
 			reqFTP.KeepAlive = False
 			reqFTP.Method = "NLST"
@@ -624,7 +629,7 @@ Public Class FtpClient
 			response = DirectCast(reqFTP.GetResponse(), FtpWebResponse)
 
 		Catch ex As UriFormatException
-			reqFTP.Abort()
+			If reqFTP IsNot Nothing Then reqFTP.Abort()
 			If response IsNot Nothing Then response.Close()
 			Return FTPConnectionStatus.InvalidServerURI
 
@@ -638,6 +643,10 @@ Public Class FtpClient
 					reqFTP.Abort()
 					If response IsNot Nothing Then response.Close()
 					Return FTPConnectionStatus.Timeout
+				Case Else
+					' No status fits, such as an unreachable host: the caller gets the error.
+					reqFTP.Abort()
+					Throw
 			End Select
 		End Try
 		reqFTP.Abort()

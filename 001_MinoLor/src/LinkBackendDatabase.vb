@@ -53,8 +53,9 @@ Public Class LinkBackendDatabase
         subKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sb.ToString(), True)
         subKey.DeleteSubKey("Control", False)
 
-        subKey.OpenSubKey("InprocServer32", True)
-        subKey.DeleteSubKey("CodeBase", False)
+        Dim inprocServerKey As Microsoft.Win32.RegistryKey = subKey.OpenSubKey("InprocServer32", True)
+        inprocServerKey.DeleteValue("CodeBase", False)
+        inprocServerKey.Close()
 
         subKey.Close()
     End Sub
@@ -213,7 +214,8 @@ Description("Whether the control should perform the relink or simply get back th
 
     Private Sub ListBoxLastBackends_SelectedIndexChanged(sender As Object, e As EventArgs) _
         Handles ListBoxLastBackends.SelectedIndexChanged
-        _backendDatabase = CStr(ListBoxLastBackends.SelectedValue)
+        ' From disk, the text box's file stays the selection when the list is filled.
+        If RadioButtonFromLastUsed.Checked Then _backendDatabase = CStr(ListBoxLastBackends.SelectedValue)
     End Sub
 
     Public Sub FillLastBackendList()

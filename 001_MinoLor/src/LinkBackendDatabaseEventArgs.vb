@@ -68,10 +68,11 @@ Public Class LinkBackendDatabaseEventArgs
         Dim inprocServerKey As RegistryKey
         inprocServerKey = regKey.OpenSubKey("InprocServer32", True)
 
-        ' Delete the CodeBase key: Not needed 
-        regKey.DeleteSubKey("CodeBase", False)
+        ' Delete the CodeBase value: Not needed 
+        inprocServerKey.DeleteValue("CodeBase", False)
 
         ' Close the registry keys now that the values have been removed. 
+        inprocServerKey.Close()
         regKey.Close()
     End Sub
 

@@ -44,9 +44,10 @@ Public Module modVolumeInfo
         Dim objDisk As New ManagementObject("Win32_LogicalDisk.DeviceID=""" & DriveLetter & ":""")
         Dim objProperty As PropertyData
         For Each objProperty In objDisk.Properties
-            ' Because of Option Compare Text, this comparison ignores case.
+            ' Because of Option Compare Text, this comparison ignores case. WMI gives the serial
+            ' as a hexadecimal string.
             If (objProperty.Name = "VolumeSerialNumber") Then
-                GetVolumeSerialNumber = CInt(objProperty.Value)
+                GetVolumeSerialNumber = Convert.ToInt32(CStr(objProperty.Value), 16)
                 Exit For
             End If
         Next

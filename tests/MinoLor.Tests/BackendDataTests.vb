@@ -86,7 +86,7 @@ Public Class BackendDataTests
 
         Scalar(_backend, "DROP TABLE tblDocument")
         Using dm As New DataManager(_backend)
-            dm.InsertWorkAndDocument(Fields("dtTitle", "Ohne Dokument"), Fields("dtHyperlink", "b.jpg"))
+            Assert.ThrowsAny(Of Exception)(Sub() dm.InsertWorkAndDocument(Fields("dtTitle", "Ohne Dokument"), Fields("dtHyperlink", "b.jpg")))
         End Using
         Assert.Equal(1L, Scalar(_backend, "SELECT COUNT(*) FROM tblWork"))
         Assert.Equal(1L, Scalar(_backend, "SELECT COUNT(*) FROM tblWorkPiece"))

@@ -57,6 +57,15 @@ Public Class FtpClientTests
     End Sub
 
     <Fact>
+    Public Sub DownloadsTheContentFromAServerThatListsTheDotEntries()
+        Using server As New DotListingFtpServer()
+            _client.ContentPath = server.Url & "/content"
+            Assert.Equal(FtpClient.FTPDownloadFileStatus.Success, _client.DownloadContent(_local))
+            Assert.Equal("content", File.ReadAllText(Path.Combine(_local, "f.txt")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DeletesFilesFoldersAndContent()
         Assert.Equal(FtpClient.FTPDeleteFileStatus.Success, _client.DeleteFile(_remote, "a file.txt"))
         Assert.False(_client.FileExist(_remote, "a file.txt"))
@@ -73,5 +82,70 @@ Public Class FtpClientTests
         Assert.Equal(FtpClient.FTPConnectionStatus.Success, _client.TestServerConnection())
         _client.Password = "wrong"
         Assert.Equal(FtpClient.FTPConnectionStatus.AccessDanied, _client.TestServerConnection())
+        _client.ServerURI = "ftp://127.0.0.1:99999/"
+        Assert.Equal(FtpClient.FTPConnectionStatus.InvalidServerURI, _client.TestServerConnection())
+        _client.ServerURI = "ftp://127.0.0.1:1/"
+        Assert.Equal(Net.WebExceptionStatus.ConnectFailure, Assert.Throws(Of Net.WebException)(Function() _client.TestServerConnection()).Status)
+    End Sub
+End Class
+
+''' <summary>
+''' An FTP server on a free port of 127.0.0.1 whose every listing starts with the "." and ".."
+''' entries that some servers send, followed by one file, f.txt, that holds "content".
+''' </summary>
+Friend Class DotListingFtpServer
+    Implements IDisposable
+    Private ReadOnly _listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+    Public ReadOnly Url As String
+
+    Public Sub New()
+        _listener.Start()
+        Url = "ftp://127.0.0.1:" & CType(_listener.LocalEndpoint, Net.IPEndPoint).Port
+        Task.Run(AddressOf Serve)
+    End Sub
+
+    Private Sub Serve()
+        Try
+            Do
+                Using client = _listener.AcceptTcpClient(), reader As New StreamReader(client.GetStream()), writer As New StreamWriter(client.GetStream()) With {.AutoFlush = True, .NewLine = vbCrLf}
+                    Dim data As Net.Sockets.TcpListener = Nothing
+                    writer.WriteLine("220 ready")
+                    Dim line = reader.ReadLine()
+                    Do While line IsNot Nothing
+                        Dim command = line.Split(" "c)(0).ToUpperInvariant()
+                        Select Case command
+                            Case "USER" : writer.WriteLine("331 password please")
+                            Case "PASS" : writer.WriteLine("230 logged in")
+                            Case "PWD" : writer.WriteLine("257 ""/""")
+                            Case "CWD" : writer.WriteLine("250 changed")
+                            Case "SIZE" : writer.WriteLine("213 7")
+                            Case "PASV"
+                                data = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+                                data.Start()
+                                Dim port = CType(data.LocalEndpoint, Net.IPEndPoint).Port
+                                writer.WriteLine($"227 Entering Passive Mode (127,0,0,1,{port \ 256},{port Mod 256})")
+                            Case "LIST", "RETR"
+                                writer.WriteLine("150 sending")
+                                Using connection = data.AcceptTcpClient(), output As New StreamWriter(connection.GetStream())
+                                    output.Write(If(command = "RETR", "content", String.Join(vbCrLf, {
+                                        "drwxr-xr-x 2 user group 4096 Jan 1 00:00 .",
+                                        "drwxr-xr-x 9 user group 4096 Jan 1 00:00 ..",
+                                        "-rw-r--r-- 1 user group 7 Jan 1 00:00 f.txt", ""})))
+                                End Using
+                                data.Stop()
+                                writer.WriteLine("226 done")
+                            Case Else : writer.WriteLine("200 ok")
+                        End Select
+                        line = reader.ReadLine()
+                    Loop
+                End Using
+            Loop
+        Catch ex As Exception
+            ' The listener was stopped.
+        End Try
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _listener.Stop()
     End Sub
 End Class

@@ -36,4 +36,18 @@ Public Class LocalDbTests
             Assert.Equal({"C:\a.accdb", "C:\b.accdb"}, ldb.GetLastBackends())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ABackendChosenFromDiskStaysWhenTheRecentListIsFilled()
+        Using ldb As New LocalDb(_local)
+            ldb.InsertLastBackend("C:\recent.accdb")
+        End Using
+        Using link As New LinkBackendDatabase()
+            link.CreateControl()
+            DirectCast(link.Controls("RadioButtonFromDisk"), Windows.Forms.RadioButton).Checked = True
+            link.BackendDatabase = "C:\chosen.accdb"
+            link.LocalDatabase = _local
+            Assert.Equal("C:\chosen.accdb", link.BackendDatabase)
+        End Using
+    End Sub
 End Class

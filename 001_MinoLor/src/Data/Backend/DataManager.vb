@@ -48,7 +48,7 @@ Public Class DataManager
         Catch ex As Exception
             ' Handle the error.
             Try
-                ' A failure is traced, rolled back and not rethrown, so the caller gets no sign
+                ' A failure is traced, rolled back and then rethrown, so the caller learns
                 ' that nothing was stored.
                 TraceHelper.WriteTraceException(ex, 0)
 
@@ -58,6 +58,7 @@ Public Class DataManager
             Catch
                 ' Do nothing here; transaction is not active.
             End Try
+            Throw
 
         Finally
             ' Open may have failed, in which case there is nothing to close.
@@ -400,25 +401,30 @@ Public Class DataManager
         ' Attachment fields are read through DAO, so _database must be a path DAO can open.
         Dim dbe As Microsoft.Office.Interop.Access.Dao.DBEngine = New Microsoft.Office.Interop.Access.Dao.DBEngine()
         Dim dbCurrentDatabase As Microsoft.Office.Interop.Access.Dao.Database = dbe.OpenDatabase(_database)
-        ' A snapshot is enough because the record is only read.
-        Dim rr As Microsoft.Office.Interop.Access.Dao.Recordset = dbCurrentDatabase.OpenRecordset($"SELECT dtThumbnail FROM tblDocument WHERE ID={documentId} AND dtSort=1", Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenSnapshot)
+        ' The database is closed also when the export fails.
+        Try
+            ' A snapshot is enough because the record is only read.
+            Dim rr As Microsoft.Office.Interop.Access.Dao.Recordset = dbCurrentDatabase.OpenRecordset($"SELECT dtThumbnail FROM tblDocument WHERE ID={documentId} AND dtSort=1", Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenSnapshot)
 
-        If rr.EOF Then
-            TraceHelper.WriteTrace($"Thumbnail for document {documentId} not found!!", 0)
-        Else
-            ' The attachment field's value is a child recordset with one record per attached file.
-            ' FileData holds the file's bytes.
-            Dim rr2 As Microsoft.Office.Interop.Access.Dao.Recordset2 = rr.Fields("dtThumbnail").Value
-
-            If Not (rr2.EOF) Then
-                Dim dtThumbFieldDao2 As Microsoft.Office.Interop.Access.Dao.Field2 = rr2.Fields("FileData")
-                dtThumbFieldDao2.SaveToFile(fileFullPath)
-            Else
+            If rr.EOF Then
                 TraceHelper.WriteTrace($"Thumbnail for document {documentId} not found!!", 0)
-            End If
-        End If
+            Else
+                ' The attachment field's value is a child recordset with one record per attached file.
+                ' FileData holds the file's bytes.
+                Dim rr2 As Microsoft.Office.Interop.Access.Dao.Recordset2 = rr.Fields("dtThumbnail").Value
 
-        dbCurrentDatabase.Close()
+                If Not (rr2.EOF) Then
+                    Dim dtThumbFieldDao2 As Microsoft.Office.Interop.Access.Dao.Field2 = rr2.Fields("FileData")
+                    dtThumbFieldDao2.SaveToFile(fileFullPath)
+                Else
+                    TraceHelper.WriteTrace($"Thumbnail for document {documentId} not found!!", 0)
+                End If
+                rr2.Close()
+            End If
+            rr.Close()
+        Finally
+            dbCurrentDatabase.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -430,30 +436,33 @@ Public Class DataManager
 
         Dim dbe As Microsoft.Office.Interop.Access.Dao.DBEngine = New Microsoft.Office.Interop.Access.Dao.DBEngine()
         Dim dbCurrentDatabase As Microsoft.Office.Interop.Access.Dao.Database = dbe.OpenDatabase(_database)
-        ' A dynaset is needed because the record is edited.
-        Dim rr As Microsoft.Office.Interop.Access.Dao.Recordset = dbCurrentDatabase.OpenRecordset($"SELECT dtThumbnail FROM tblDocument WHERE ID={documentId} AND dtSort=1", Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenDynaset)
+        ' The database is closed also when the file can't be loaded, which drops the edit.
+        Try
+            ' A dynaset is needed because the record is edited.
+            Dim rr As Microsoft.Office.Interop.Access.Dao.Recordset = dbCurrentDatabase.OpenRecordset($"SELECT dtThumbnail FROM tblDocument WHERE ID={documentId} AND dtSort=1", Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenDynaset)
 
-        If rr.EOF Then
-            TraceHelper.WriteTrace($"Thumbnail for document {documentId} not found!!", 0)
-        Else
-            ' The parent record must be in edit mode before its attachment recordset can change.
-            rr.Edit()
+            If rr.EOF Then
+                TraceHelper.WriteTrace($"Thumbnail for document {documentId} not found!!", 0)
+            Else
+                ' The parent record must be in edit mode before its attachment recordset can change.
+                rr.Edit()
 
-            Dim rr2 As Microsoft.Office.Interop.Access.Dao.Recordset2 = rr.Fields("dtThumbnail").Value
-            rr2.AddNew()
+                Dim rr2 As Microsoft.Office.Interop.Access.Dao.Recordset2 = rr.Fields("dtThumbnail").Value
+                rr2.AddNew()
 
-            Dim dtThumbFieldDao2 As Microsoft.Office.Interop.Access.Dao.Field2 = rr2.Fields("FileData")
-            dtThumbFieldDao2.LoadFromFile(fileFullPath)
+                Dim dtThumbFieldDao2 As Microsoft.Office.Interop.Access.Dao.Field2 = rr2.Fields("FileData")
+                dtThumbFieldDao2.LoadFromFile(fileFullPath)
 
-            ' The child record is saved first and the parent record last.
-            rr2.Update()
-            rr2.Close()
+                ' The child record is saved first and the parent record last.
+                rr2.Update()
+                rr2.Close()
 
-            rr.Update()
-            rr.Close()
-        End If
-
-        dbCurrentDatabase.Close()
+                rr.Update()
+                rr.Close()
+            End If
+        Finally
+            dbCurrentDatabase.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -470,11 +479,11 @@ Public Class DataManager
             End If
 
             cmdUpdate.Connection = _cn
-            cmdUpdate.CommandText = "UPDATE tblDocument SET dtThumbnail.FileData = @dtThumbnail WHERE fiDocument = @fiDocument"
+            cmdUpdate.CommandText = "UPDATE tblDocument SET dtThumbnail.FileData = @dtThumbnail WHERE ID = @fiDocument"
 
             Dim fs As New System.IO.FileStream(fileFullPath, IO.FileMode.Open, IO.FileAccess.Read)
             Dim br As New System.IO.BinaryReader(fs)
-            Dim fileData(CInt(fs.Length)) As Byte
+            Dim fileData(CInt(fs.Length) - 1) As Byte
 
             'Read file from file stream
             br.Read(fileData, 0, CInt(fs.Length))

@@ -169,6 +169,7 @@ Namespace Data.Frontend
                 dbt.Fields.Append(dbt.CreateField("dtFooterLogoLeft", DataTypeEnum.dbAttachment))
                 dbt.Fields.Append(dbt.CreateField("dtFooterLogoRight", DataTypeEnum.dbAttachment))
                 dbt = Nothing
+                dbs.Close()
             End If
             If strOldVersion = "1.003" Then
 
@@ -500,12 +501,15 @@ Namespace Data.Frontend
             Dim dbtFE As TableDef
 
             dbFE = (New DBEngine).OpenDatabase(_database)
-            dbtFE = dbFE.TableDefs(tableName)
-            ' The table must already exist in the frontend TableDefs, otherwise the lookup above
-            ' throws. The link is replaced with a path to backendDb only.
-            dbtFE.Connect = ";DATABASE=" & backendDb
-            dbtFE.RefreshLink()
-            dbFE.Close()
+            Try
+                dbtFE = dbFE.TableDefs(tableName)
+                ' The table must already exist in the frontend TableDefs, otherwise the lookup
+                ' above throws. The link is replaced with a path to backendDb only.
+                dbtFE.Connect = ";DATABASE=" & backendDb
+                dbtFE.RefreshLink()
+            Finally
+                dbFE.Close()
+            End Try
         End Sub
 
         ''' <summary>
