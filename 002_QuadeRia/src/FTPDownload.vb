@@ -77,7 +77,7 @@ Description("This event is fired if the download has been cancelled.")> _
                     ftpRes = _myFtpClient.DownloadFile(_myFtpClient.ContentPath, ftpContent(i).FileName, DownloadPath, _bw, ftpContent(i).Size)
 
                     If ftpRes = FTPDownloadFileStatus.Success Then
-                        Exit For
+                        Exit Sub
                     ElseIf ftpRes = FTPDownloadFileStatus.Cancelled Then
                         e.Cancel = True
                         Exit Sub
@@ -89,7 +89,8 @@ Description("This event is fired if the download has been cancelled.")> _
 
             End If
         Next
-
+        ' A failed download or a folder without the archive ends the worker with an error.
+        Throw New IO.IOException("quararexwv.zip could not be downloaded from " & FTPContentPath)
     End Sub
 
     Private Sub FTPDownload_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
@@ -151,10 +152,10 @@ Description("This event is fired if the download has been cancelled.")> _
     End Sub
 
     Private Sub _bw_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles _bw.RunWorkerCompleted
+        ProgressBarDownload.Value = 0
+        ButtonCancel.Visible = False
+        ButtonStartDownload.Enabled = True
         If e.Error Is Nothing Then
-            ProgressBarDownload.Value = 0
-            ButtonCancel.Visible = False
-            ButtonStartDownload.Enabled = True
             If e.Cancelled Then
                 LabelFile.Text = "Download cancelled"
                 RaiseEvent DownloadCancelled(Me, New System.EventArgs())

@@ -382,26 +382,31 @@ Public Class FormMain
                 Return
             End If
 
-            If Not String.IsNullOrEmpty(sfd.FileName) Then
-                ' The same HyperlinkBase rule applies as for a new empty backend.
-                Dim hyperlink_base_target As String = IO.Path.Combine(IO.Path.GetDirectoryName(sfd.FileName), "HyperlinkBase")
-                If My.Computer.FileSystem.DirectoryExists(hyperlink_base_target) Then
-                    MessageBox.Show(MinoLor.TranslationHelper.Translate("Der von Ihnen gewählte Pfad enthält bereits eine HyperlinkBase mit Daten, weswegen hier keine neue Datenbankstruktur erstellt werden kann. Bitte wiederholen Sie den Vorgang und wählen Sie einen anderen Pfad aus."), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                    Exit Sub
-                Else
-                    Using SourceStream As IO.FileStream = IO.File.OpenRead(My.Settings.BackendDb)
-                        Using DestinationStream As IO.FileStream = sfd.OpenFile
-                            SourceStream.CopyTo(DestinationStream)
+            ' A locked file or a missing HyperlinkBase folder is reported like the other errors here.
+            Try
+                If Not String.IsNullOrEmpty(sfd.FileName) Then
+                    ' The same HyperlinkBase rule applies as for a new empty backend.
+                    Dim hyperlink_base_target As String = IO.Path.Combine(IO.Path.GetDirectoryName(sfd.FileName), "HyperlinkBase")
+                    If My.Computer.FileSystem.DirectoryExists(hyperlink_base_target) Then
+                        MessageBox.Show(MinoLor.TranslationHelper.Translate("Der von Ihnen gewählte Pfad enthält bereits eine HyperlinkBase mit Daten, weswegen hier keine neue Datenbankstruktur erstellt werden kann. Bitte wiederholen Sie den Vorgang und wählen Sie einen anderen Pfad aus."), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        Exit Sub
+                    Else
+                        Using SourceStream As IO.FileStream = IO.File.OpenRead(My.Settings.BackendDb)
+                            Using DestinationStream As IO.FileStream = sfd.OpenFile
+                                SourceStream.CopyTo(DestinationStream)
+                            End Using
                         End Using
-                    End Using
 
-                    ' The HyperlinkBase copied is the one beside the current backend file, so it
-                    ' belongs to that backend.
-                    Dim hyperlink_base As String = IO.Path.Combine(IO.Path.GetDirectoryName(My.Settings.BackendDb), "HyperlinkBase")
-                    My.Computer.FileSystem.CopyDirectory(hyperlink_base, hyperlink_base_target, True)
-                    MessageBox.Show(String.Format(MinoLor.TranslationHelper.Translate("Die aktuelle Datenbank wurde erfolgreich in das Verzeichnis {0} dupliziert."), sfd.FileName), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        ' The HyperlinkBase copied is the one beside the current backend file, so it
+                        ' belongs to that backend.
+                        Dim hyperlink_base As String = IO.Path.Combine(IO.Path.GetDirectoryName(My.Settings.BackendDb), "HyperlinkBase")
+                        My.Computer.FileSystem.CopyDirectory(hyperlink_base, hyperlink_base_target, True)
+                        MessageBox.Show(String.Format(MinoLor.TranslationHelper.Translate("Die aktuelle Datenbank wurde erfolgreich in das Verzeichnis {0} dupliziert."), sfd.FileName), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    End If
                 End If
-            End If
+            Catch ex As Exception
+                MessageBox.Show(ex.Message, ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Try
         End Using
     End Sub
 

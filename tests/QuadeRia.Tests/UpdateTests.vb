@@ -45,6 +45,27 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
+    Public Sub AFolderWithoutTheArchiveEndsTheDownloadAsCancelledAndItCanBeRetried()
+        Dim ended As String = Nothing
+        Using dialogs As New Dialogs(), form As New Form(), download As New FTPDownload()
+            AddHandler download.DownloadCompleted, Sub() ended = "completed"
+            AddHandler download.DownloadCancelled, Sub() ended = "cancelled"
+            form.Controls.Add(download)
+            form.Show()
+            download.FTPContentPath = CStr(MySettings.Default("UpdateDownloadServer"))
+            download.DownloadPath = _folder
+            download.StartDownload()
+            Do While ended Is Nothing
+                System.Windows.Forms.Application.DoEvents()
+            Loop
+            Assert.Equal("cancelled", ended)
+            Assert.StartsWith("quararexwv.zip could not be downloaded", dialogs.Texts.Single().Trim())
+            Assert.True(download.ButtonStartDownload.Enabled)
+            Assert.False(download.ButtonCancel.Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UpdateIsDownloadedInstalledAndApplied()
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "stubs", "UpdateServer", "quararexwv.zip"), Path.Combine(_serverFolder, "quararexwv.zip"))
         Dim backend = MakeDb(Path.Combine(_folder, "quararexb.accdb"), "backend")
