@@ -58,10 +58,8 @@ namespace Quararex.Azure
                     .Where(e => e.UserKey == UserKey && e.BackendId == BackendId)
                     .ToEnumerableAsync();
             }
-            catch (MobileServiceInvalidOperationException) { }
-            catch (Exception) { }
-
-            return null;
+            catch (MobileServiceInvalidOperationException) { throw; }
+            catch (Exception) { throw; }
         }
 
         /// <summary>
@@ -75,9 +73,9 @@ namespace Quararex.Azure
             {
                 return await table.LookupAsync(entityId);
             }
-            catch (MobileServiceInvalidOperationException) { }
-            catch (Exception) { }
-            return null;
+            catch (MobileServiceInvalidOperationException msioe) when (msioe.Response?.StatusCode == System.Net.HttpStatusCode.NotFound) { return null; }
+            catch (MobileServiceInvalidOperationException) { throw; }
+            catch (Exception) { throw; }
         }
 
         public async Task<Contact> GetContactByClienIdAsync(int clientId)
@@ -88,9 +86,8 @@ namespace Quararex.Azure
                     .Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.ClientId == clientId)
                     .ToEnumerableAsync()).FirstOrDefault();
             }
-            catch (MobileServiceInvalidOperationException) { }
-            catch (Exception) { }
-            return null;
+            catch (MobileServiceInvalidOperationException) { throw; }
+            catch (Exception) { throw; }
         }
 
         /// <summary>
@@ -118,9 +115,8 @@ namespace Quararex.Azure
                 }
                 return allItems;
             }
-            catch (MobileServiceInvalidOperationException) { }
-            catch (Exception) { }
-            return null;
+            catch (MobileServiceInvalidOperationException) { throw; }
+            catch (Exception) { throw; }
         }
 
         /// <summary>
@@ -134,7 +130,7 @@ namespace Quararex.Azure
             {
                 var allItems = new List<Contact>();
                 var items = await table
-                    .Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync)
+                    .Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted()
                     .IncludeTotalCount().ToEnumerableAsync();
                 var ct = (items as IQueryResultEnumerable<Contact>).TotalCount;
                 var totalPages = Math.Ceiling(ct / 50.0);
@@ -143,15 +139,14 @@ namespace Quararex.Azure
                 for (int page = 2; page <= totalPages; page++)
                 {
                     items = await table
-                        .Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync)
+                        .Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted()
                         .Skip((page - 1) * 50).ToEnumerableAsync();
                     allItems.AddRange(items);
                 }
                 return allItems;
             }
-            catch(MobileServiceInvalidOperationException) { }
-            catch(Exception) { }
-            return null;
+            catch(MobileServiceInvalidOperationException) { throw; }
+            catch(Exception) { throw; }
         }
 
         /// <summary>

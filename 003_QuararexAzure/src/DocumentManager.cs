@@ -40,11 +40,11 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
-                return null;
+                throw;
             }
             catch (Exception e)
             {
-                return null;
+                throw;
             }
         }
 
@@ -56,11 +56,11 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
-                return null;
+                throw;
             }
             catch (Exception e)
             {
-                return null;
+                throw;
             }
         }
 
@@ -72,11 +72,11 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
-                return null;
+                throw;
             }
             catch (Exception e)
             {
-                return null;
+                throw;
             }
         }
 
@@ -104,11 +104,11 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
-                return null;
+                throw;
             }
             catch (Exception e)
             {
-                return null;
+                throw;
             }
         }
 
@@ -118,7 +118,7 @@ namespace Quararex.Azure
             {
                 //Page Size is 50 in easy tables
                 var allItems = new List<Document>();
-                var by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeTotalCount().ToEnumerableAsync();
+                var by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().IncludeTotalCount().ToEnumerableAsync();
 
                 long ct = (by as IQueryResultEnumerable<Document>).TotalCount;
                 double totalPages = Math.Ceiling(ct / (double)50);
@@ -127,7 +127,7 @@ namespace Quararex.Azure
 
                 for (int page = 2; page <= totalPages; page++)
                 {
-                    by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).Skip((page - 1) * 50).ToEnumerableAsync();
+                    by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().Skip((page - 1) * 50).ToEnumerableAsync();
 
                     allItems.AddRange(by);
                 }
@@ -136,11 +136,11 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
-                return null;
+                throw;
             }
             catch (Exception e)
             {
-                return null;
+                throw;
             }
         }
 

@@ -43,11 +43,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         // Get items with paging. Default page size is 50 items
@@ -60,11 +61,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         public async Task<List<HangingPlanItem>> GetAllHangingPlanItemsAsync()
@@ -93,11 +95,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         // Get items with paging. Default page size is 50 items
@@ -127,11 +130,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         //CRUD

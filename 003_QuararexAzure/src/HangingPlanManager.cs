@@ -43,11 +43,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         // Get items with paging. Default page size is 50 items
@@ -61,11 +62,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }      
         
         public async Task<List<HangingPlan>> GetAllHangingPlansAsync()
@@ -94,11 +96,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         // Get items with paging. Default page size is 50 items
@@ -110,7 +113,7 @@ namespace Quararex.Azure
                 List<HangingPlan> allItems = new List<HangingPlan>();
 
                 //works for logged-in user and compatible api
-                var everything = await table.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeTotalCount().ToEnumerableAsync();
+                var everything = await table.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().IncludeTotalCount().ToEnumerableAsync();
                 var numItems = (everything as IQueryResultEnumerable<HangingPlan>).TotalCount;
 
                 // Figure out how many queries we'll need to run to pull down all the data (based off an default page size of 50 items)
@@ -120,7 +123,7 @@ namespace Quararex.Azure
                 // For each additional page, query and add to the allItems variable
                 for (int currentPage = 2; currentPage <= numPages; currentPage++)
                 {
-                    var items = await table.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).Skip((currentPage - 1) * 50).ToEnumerableAsync();
+                    var items = await table.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().Skip((currentPage - 1) * 50).ToEnumerableAsync();
                     allItems.AddRange(items);
                 }
 
@@ -128,11 +131,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         //CRUD

@@ -111,12 +111,20 @@ namespace Quararex.Azure
         }
 
         /// <summary>
+        /// The container of that name; BlobContainer, created when missing, for the constructor's.
+        /// </summary>
+        private CloudBlobContainer ContainerFor(string containerName)
+        {
+            return containerName == this.ContainerName ? this.BlobContainer : this.BlobClient.GetContainerReference(containerName);
+        }
+
+        /// <summary>
         /// アップロードする。
         /// </summary>
         /// <returns></returns>
         public async Task UploadBlobInContainerAsync(String localFilePath, String containerName, String blobName, CancellationToken ct)
         {
-            CloudBlockBlob blockBlob = this.BlobContainer.GetBlockBlobReference(blobName);
+            CloudBlockBlob blockBlob = this.ContainerFor(containerName).GetBlockBlobReference(blobName);
             using(var fileStream = System.IO.File.OpenRead(localFilePath))
             {
                 await blockBlob.UploadFromStreamAsync(fileStream, ct);
@@ -129,7 +137,7 @@ namespace Quararex.Azure
         /// <returns></returns>
         public async Task DeleteBlobFromContainerAsync(String containerName, String blobName, CancellationToken ct)
         {
-            CloudBlockBlob blockBlob = this.BlobContainer.GetBlockBlobReference(blobName);
+            CloudBlockBlob blockBlob = this.ContainerFor(containerName).GetBlockBlobReference(blobName);
 
             // 削除する
             await blockBlob.DeleteIfExistsAsync(ct);
@@ -141,7 +149,7 @@ namespace Quararex.Azure
         /// <returns></returns>
         public async Task DownloadBlobFromContainerAsync(String containerName, String blobName, String downloadPath, CancellationToken ct)
         {
-            CloudBlockBlob blockBlob = this.BlobContainer.GetBlockBlobReference(blobName);
+            CloudBlockBlob blockBlob = this.ContainerFor(containerName).GetBlockBlobReference(blobName);
 
             // ダウンロードする
             await blockBlob.DownloadToFileAsync(downloadPath, FileMode.Create, ct);

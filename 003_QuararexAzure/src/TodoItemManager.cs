@@ -47,11 +47,10 @@ namespace Quararex.Azure
 
                 return new ObservableCollection<TodoItem>(items);
             }
-            catch (MobileServiceInvalidOperationException msioe) {
+            catch (MobileServiceInvalidOperationException msioe) { throw;
             }
-            catch (Exception e) {
+            catch (Exception e) { throw;
             }
-            return null;
         }
 
         public async Task SaveTaskAsync(TodoItem item) {

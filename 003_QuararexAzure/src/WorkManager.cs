@@ -54,11 +54,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         public async Task<Work> GetWorkAsync(string entityId)
@@ -69,13 +70,18 @@ namespace Quararex.Azure
 
                 return work;
             }
+            catch (MobileServiceInvalidOperationException msioe) when (msioe.Response?.StatusCode == System.Net.HttpStatusCode.NotFound)
+            {
+                return null;
+            }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         public async Task<Work> GetWorkByClienIdAsync(int clientId)
@@ -94,11 +100,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         public async Task<List<Work>> GetAllWorksAsync()
@@ -122,11 +129,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         public async Task<List<Work>> GetUpdatedWorksAsync(DateTime fromLastSync)
@@ -135,14 +143,14 @@ namespace Quararex.Azure
             {
                 const int pageSize = 50;
                 List<Work> allItems = new List<Work>();
-                IEnumerable<Work> items = await table.Where((e) => e.UserKey == this.UserKey && e.BackendId == this.BackendId && e.UpdatedAt >= fromLastSync).IncludeTotalCount().ToEnumerableAsync();
+                IEnumerable<Work> items = await table.Where((e) => e.UserKey == this.UserKey && e.BackendId == this.BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().IncludeTotalCount().ToEnumerableAsync();
                 long ct = ((IQueryResultEnumerable<Work>)items).TotalCount;
                 double totalPages = Math.Ceiling(ct / (double)pageSize);
 
                 allItems.AddRange(items);
                 for (int page = 1 + 1; page <= totalPages; page++)
                 {
-                    items = await table.Where((e) => e.UserKey == this.UserKey && e.BackendId == this.BackendId && e.UpdatedAt >= fromLastSync).Skip((page - 1) * pageSize).ToEnumerableAsync();
+                    items = await table.Where((e) => e.UserKey == this.UserKey && e.BackendId == this.BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().Skip((page - 1) * pageSize).ToEnumerableAsync();
                     allItems.AddRange(items);
                 }
 
@@ -150,11 +158,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         public async Task<IEnumerable<Work>> GetWorksByContactIdAsync(string contactId)
@@ -169,11 +178,12 @@ namespace Quararex.Azure
             }
             catch (MobileServiceInvalidOperationException msioe)
             {
+                throw;
             }
             catch (Exception e)
             {
+                throw;
             }
-            return null;
         }
 
         public async Task SaveTaskAsync(Work item)

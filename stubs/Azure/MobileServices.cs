@@ -51,7 +51,10 @@ namespace Microsoft.WindowsAzure.MobileServices
 
     public class MobileServiceInvalidOperationException : InvalidOperationException
     {
-        public MobileServiceInvalidOperationException(string message) : base(message) { }
+        public MobileServiceInvalidOperationException(string message, HttpResponseMessage response = null) : base(message) { Response = response; }
+
+        /// <summary>The backend's answer, where there was one.</summary>
+        public HttpResponseMessage Response { get; }
     }
 
     /// <summary>Marks the property that holds the backend's version of an item.</summary>
@@ -164,15 +167,15 @@ namespace Microsoft.WindowsAzure.MobileServices
 
         internal List<T> ReadAll(bool includeDeleted)
         {
-            return Change(rows => false).Where(row => includeDeleted || (bool?)PropertyOf(row, "deleted")?.Value != true)
+            return Change(rows => false).Where(row => includeDeleted || !IsDeleted(row))
                 .Select(row => row.ToObject<T>()).ToList();
         }
 
         public Task<T> LookupAsync(object id)
         {
-            var row = Change(rows => false).FirstOrDefault(r => (string)IdOf(r) == Convert.ToString(id));
+            var row = Change(rows => false).FirstOrDefault(r => (string)IdOf(r) == Convert.ToString(id) && !IsDeleted(r));
             if (row == null)
-                throw new MobileServiceInvalidOperationException("The item does not exist.");
+                throw new MobileServiceInvalidOperationException("The item does not exist.", new HttpResponseMessage(System.Net.HttpStatusCode.NotFound));
             return Task.FromResult(row.ToObject<T>());
         }
 
@@ -201,9 +204,9 @@ namespace Microsoft.WindowsAzure.MobileServices
             var item = JObject.FromObject(instance);
             Change(rows =>
             {
-                var index = rows.IndexOf(rows.FirstOrDefault(r => (string)IdOf(r) == (string)IdOf(item)));
+                var index = rows.IndexOf(rows.FirstOrDefault(r => (string)IdOf(r) == (string)IdOf(item) && !IsDeleted(r)));
                 if (index < 0)
-                    throw new MobileServiceInvalidOperationException("The item does not exist.");
+                    throw new MobileServiceInvalidOperationException("The item does not exist.", new HttpResponseMessage(System.Net.HttpStatusCode.NotFound));
                 SetSystemProperty(item, "CreatedAt", PropertyOf(rows[index], "CreatedAt")?.Value);
                 Stamp(item, DateTimeOffset.UtcNow);
                 rows[index] = item;
@@ -218,10 +221,19 @@ namespace Microsoft.WindowsAzure.MobileServices
             var id = (string)IdOf(JObject.FromObject(instance));
             Change(rows =>
             {
-                var row = rows.FirstOrDefault(r => (string)IdOf(r) == id);
+                var row = rows.FirstOrDefault(r => (string)IdOf(r) == id && !IsDeleted(r));
                 if (row == null)
-                    throw new MobileServiceInvalidOperationException("The item does not exist.");
-                rows.Remove(row);
+                    throw new MobileServiceInvalidOperationException("The item does not exist.", new HttpResponseMessage(System.Net.HttpStatusCode.NotFound));
+                // Items with a Deleted member are soft-deleted: kept, marked and stamped, so a query
+                // with IncludeDeleted still finds them.
+                var deleted = PropertyOf(row, "deleted");
+                if (deleted == null)
+                    rows.Remove(row);
+                else
+                {
+                    deleted.Value = true;
+                    Stamp(row, DateTimeOffset.UtcNow);
+                }
                 return true;
             });
             return Task.CompletedTask;
@@ -233,6 +245,11 @@ namespace Microsoft.WindowsAzure.MobileServices
             if (property == null)
                 throw new MobileServiceInvalidOperationException("The type " + typeof(T).Name + " has no id member.");
             return property.Value;
+        }
+
+        private static bool IsDeleted(JObject item)
+        {
+            return (bool?)PropertyOf(item, "deleted")?.Value == true;
         }
 
         private static JProperty PropertyOf(JObject item, string name)

@@ -88,6 +88,7 @@ namespace QuararexAzure.Tests
             Assert.Single(await manager.GetUpdatedDocumentsAsync(before));
             await manager.DeleteAsync(doc);
             Assert.Empty(await manager.GetAllDocumentsAsync());
+            Assert.True((await manager.GetUpdatedDocumentsAsync(before)).Single().Deleted);
         }
 
         [Fact]
@@ -140,13 +141,17 @@ namespace QuararexAzure.Tests
         }
 
         [Fact]
-        public async Task UpdateOfUnknownItemFailsAndListsAnswerNullOnError()
+        public async Task UpdateOfUnknownItemFailsAndSoDoQueriesOnAnUnreadableStore()
         {
             await Assert.ThrowsAsync<MobileServiceInvalidOperationException>(
                 () => ContactManager.DefaultManager.SaveTaskAsync(new Contact { Id = "nope" }));
-            Directory.CreateDirectory(Path.Combine(MobileServiceClient.StoreRoot, "mobilebackend.example_443"));
-            File.WriteAllText(Path.Combine(MobileServiceClient.StoreRoot, "mobilebackend.example_443", "Contact.json"), "not json");
-            Assert.Null(await ContactManager.DefaultManager.GetAllContactsAsync());
+            var store = Path.Combine(MobileServiceClient.StoreRoot, "mobilebackend.example_443");
+            Directory.CreateDirectory(store);
+            foreach (var table in new[] { "Contact", "Work", "HangingPlan" })
+                File.WriteAllText(Path.Combine(store, table + ".json"), "not json");
+            await Assert.ThrowsAnyAsync<Exception>(() => ContactManager.DefaultManager.GetAllContactsAsync());
+            await Assert.ThrowsAnyAsync<Exception>(() => WorkManager.DefaultManager.GetUpdatedWorksAsync(DateTime.UtcNow));
+            await Assert.ThrowsAnyAsync<Exception>(() => HangingPlanManager.DefaultManager.GetHangingPlanByClientIdAsync(1));
         }
 
         [Fact]
