@@ -182,7 +182,7 @@ namespace SyteLix
                 tempCount++;
             }
             if (progress != null) progress.Report(100);
-            LastSyncContactsRemoteToLocal = tempLastSync.DateTime;
+            LastSyncContactsRemoteToLocal = tempLastSync.LocalDateTime;
 
             DataTable localEntities = GetLocalContacts();
             var totalRemoteEntities = await contactManager.GetAllContactsAsync();
@@ -329,7 +329,7 @@ namespace SyteLix
                 tempCount++;
             }
             if (progress != null) progress.Report(100);
-            LastSyncWorksRemoteToLocal = tempLastSync.DateTime;
+            LastSyncWorksRemoteToLocal = tempLastSync.LocalDateTime;
 
             DataTable localEntities = GetLocalWorks();
             var totalRemoteEntities = await workManager.GetAllWorksAsync();
@@ -380,9 +380,9 @@ namespace SyteLix
                             remoteEntity.DateOfCreation != dtDateOfCreation ||
                             remoteEntity.Title != dtTitle ||
                             remoteEntity.Description != dtDescription ||
-                            remoteEntity.Width != dtWidth ||
-                            remoteEntity.Height != dtHeight ||
-                            remoteEntity.Depth != dtDepth;
+                            remoteEntity.Width != (int)dtWidth ||
+                            remoteEntity.Height != (int)dtHeight ||
+                            remoteEntity.Depth != (int)dtDepth;
                     }
 
                     if (syncEntity)
@@ -390,7 +390,7 @@ namespace SyteLix
                         remoteEntity.Date = dtDate;
                         if (remoteEntity.ContactClientId != fiArtist)
                         {
-                            remoteEntity.ContactId = (await ContactManager.DefaultManager.GetContactByClienIdAsync(fiArtist.Value))?.Id;
+                            remoteEntity.ContactId = fiArtist.HasValue ? (await ContactManager.DefaultManager.GetContactByClienIdAsync(fiArtist.Value))?.Id : null;
                             remoteEntity.ContactClientId = fiArtist;
                         }
                         remoteEntity.DateOfCreation = dtDateOfCreation;
@@ -471,6 +471,7 @@ namespace SyteLix
                             Directory.CreateDirectory(workPath);
                         }
                         File.Copy(documentFilePath, documentFile, true);
+                        File.Delete(documentFilePath);
                         dictFields["dtHyperlink"] = "\\Work\\" + entity.WorkClientId + "\\" + Path.GetFileName(blobName);
                         int newClientId = bdm.InsertDocument(entity.WorkClientId, dictFields);
                         bdm.SaveThumbnailInDocument(newClientId, documentFile);
@@ -509,7 +510,7 @@ namespace SyteLix
                 tempCount++;
             }
             if (progress != null) progress.Report(100);
-            LastSyncDocumentsRemoteToLocal = tempLastSync.DateTime;
+            LastSyncDocumentsRemoteToLocal = tempLastSync.LocalDateTime;
 
             var totalRemoteEntities = await documentManager.GetAllDocumentsAsync();
             DataTable localEntities = GetLocalDocuments();
@@ -522,6 +523,7 @@ namespace SyteLix
             foreach (var entity in remoteEntitiesForDelete)
             {
                 await documentManager.DeleteAsync(entity);
+                if (String.IsNullOrEmpty(entity.Hyperlink)) continue;
                 var blobName = Path.Combine(BackendId, entity.Hyperlink.Substring(1, entity.Hyperlink.Length - 1));
                 await CloudStorage.DeleteBlobFromContainerAsync(UserKey, blobName, ct);
             }
@@ -660,7 +662,7 @@ namespace SyteLix
                 tempCount++;
             }
             if (progress != null) progress.Report(100);
-            LastSyncHangingPlansRemoteToLocal = tempLastSync.DateTime;
+            LastSyncHangingPlansRemoteToLocal = tempLastSync.LocalDateTime;
 
             var totalRemoteEntities = await manager.GetAllHangingPlansAsync();
             DataTable localEntities = GetLocalHangingPlans();
@@ -669,7 +671,8 @@ namespace SyteLix
                             select row.Field<int>("ID")
                            ).ToList();
 
-            var remoteEntitiesForDelete = totalRemoteEntities.Where(re => !localIDs.Contains(re.ClientId)).ToList();
+            // A plan made in the cloud has no client id yet; it is kept, not taken for one deleted locally.
+            var remoteEntitiesForDelete = totalRemoteEntities.Where(re => re.ClientId != 0 && !localIDs.Contains(re.ClientId)).ToList();
             foreach (var item in remoteEntitiesForDelete)
             {
                 await manager.DeleteAsync(item);
@@ -820,7 +823,7 @@ namespace SyteLix
                 tempCount++;
             }
             if (progress != null) progress.Report(100);
-            LastSyncHangingPlanItemsRemoteToLocal = tempLastSync.DateTime;
+            LastSyncHangingPlanItemsRemoteToLocal = tempLastSync.LocalDateTime;
 
             var totalRemoteEntities = await hangingPlanItemManager.GetAllHangingPlanItemsAsync();
             DataTable localEntities = GetLocalHangingPlanItems();

@@ -113,6 +113,9 @@ namespace SyteLix.Tests
             ada.Surname = "King";
             await contacts.SaveTaskAsync(ada);
             Execute(backend, "DELETE FROM tblWork WHERE ID = ?", 2);
+            var plan = new HangingPlan { Description = "aus der Cloud" };
+            await HangingPlanManager.DefaultManager.SaveTaskAsync(plan);
+            await DocumentManager.DefaultManager.DeleteAsync((await DocumentManager.DefaultManager.GetAllDocumentsAsync()).Single());
 
             await SyncAll(sync);
 
@@ -120,6 +123,27 @@ namespace SyteLix.Tests
             Assert.Equal(new[] { "King", "Hopper" }, rows.Rows.Cast<System.Data.DataRow>().Select(r => r["dtSurname"]));
             Assert.Equal(2, (await contacts.GetContactAsync(newContact.Id)).ClientId);
             Assert.Equal(new[] { 1 }, (await WorkManager.DefaultManager.GetAllWorksAsync()).Select(w => w.ClientId));
+            Assert.Equal(0, DataUtility.ExecuteSelect(backend, "SELECT ID FROM tblDocument").Rows.Count);
+            Assert.Contains(await HangingPlanManager.DefaultManager.GetAllHangingPlansAsync(), p => p.Id == plan.Id);
+        }
+
+        [Fact]
+        public async Task AClearedArtistAndADeletedDocumentWithoutAFileReachTheCloud()
+        {
+            var sync = new Sync(userKey, backend, local);
+            Execute(backend, "INSERT INTO tblDocument (fiWork, dtSort, dtHyperlink) VALUES (?, ?, ?)", 1, 2, "");
+            // The next sync takes back what this one sent, unless the time it keeps (in whole
+            // seconds) is later; so a second sync a second later, and the local changes after it.
+            await SyncAll(sync);
+            await Task.Delay(1100);
+            await SyncAll(sync);
+            Execute(backend, "UPDATE tblWork SET fiArtist = NULL WHERE ID = ?", 1);
+            Execute(backend, "DELETE FROM tblDocument WHERE dtHyperlink = ?", "");
+
+            await SyncAll(sync);
+
+            Assert.Null((await WorkManager.DefaultManager.GetAllWorksAsync()).Single(w => w.ClientId == 1).ContactClientId);
+            Assert.Single(await DocumentManager.DefaultManager.GetAllDocumentsAsync());
         }
 
         [Fact]
