@@ -66,12 +66,12 @@ namespace SyteLix
             ldb.SetSettingValueDate(settingName, value);
         }
 
-        public async Task UpdateLastSync() { LastSync = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).DateTime.AddSeconds(1); }
-        private async Task UpdateLastSyncContactsLocalToRemote() { LastSyncContactsLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).DateTime.AddSeconds(1); }
-        private async Task UpdateLastSyncWorksLocalToRemote() { LastSyncWorksLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).DateTime.AddSeconds(1); }
-        private async Task UpdateLastSyncDocumentsLocalToRemote() { LastSyncDocumentsLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).DateTime.AddSeconds(1); }
-        private async Task UpdateLastSyncHangingPlansLocalToRemote() { LastSyncHangingPlansLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).DateTime.AddSeconds(1); }
-        private async Task UpdateLastSyncHangingPlanItemsLocalToRemote() { LastSyncHangingPlanItemsLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).DateTime.AddSeconds(1); }
+        public async Task UpdateLastSync() { LastSync = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
+        private async Task UpdateLastSyncContactsLocalToRemote() { LastSyncContactsLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
+        private async Task UpdateLastSyncWorksLocalToRemote() { LastSyncWorksLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
+        private async Task UpdateLastSyncDocumentsLocalToRemote() { LastSyncDocumentsLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
+        private async Task UpdateLastSyncHangingPlansLocalToRemote() { LastSyncHangingPlansLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
+        private async Task UpdateLastSyncHangingPlanItemsLocalToRemote() { LastSyncHangingPlanItemsLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
 
         public Sync(string userKey, string backendDb, string localDb)
         {
