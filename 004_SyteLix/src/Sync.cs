@@ -130,7 +130,8 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            var remoteUpdatedEntitiesList = await contactManager.GetUpdatedContactsAsync(LastSyncContactsRemoteToLocal.ToUniversalTime());
+            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
+            var remoteUpdatedEntitiesList = await contactManager.GetUpdatedContactsAsync((LastSyncContactsLocalToRemote > LastSyncContactsRemoteToLocal ? LastSyncContactsLocalToRemote : LastSyncContactsRemoteToLocal).ToUniversalTime());
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -264,7 +265,8 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            var remoteUpdatedEntitiesList = await workManager.GetUpdatedWorksAsync(LastSyncWorksRemoteToLocal.ToUniversalTime());
+            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
+            var remoteUpdatedEntitiesList = await workManager.GetUpdatedWorksAsync((LastSyncWorksLocalToRemote > LastSyncWorksRemoteToLocal ? LastSyncWorksLocalToRemote : LastSyncWorksRemoteToLocal).ToUniversalTime());
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -440,7 +442,8 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            var remoteUpdatedEntitiesList = await documentManager.GetUpdatedDocumentsAsync(LastSyncDocumentsRemoteToLocal.ToUniversalTime());
+            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
+            var remoteUpdatedEntitiesList = await documentManager.GetUpdatedDocumentsAsync((LastSyncDocumentsLocalToRemote > LastSyncDocumentsRemoteToLocal ? LastSyncDocumentsLocalToRemote : LastSyncDocumentsRemoteToLocal).ToUniversalTime());
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -619,7 +622,8 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            var remoteUpdatedEntitiesList = await manager.GetUpdatedHangingPlansAsync(LastSyncHangingPlansRemoteToLocal.ToUniversalTime());
+            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
+            var remoteUpdatedEntitiesList = await manager.GetUpdatedHangingPlansAsync((LastSyncHangingPlansLocalToRemote > LastSyncHangingPlansRemoteToLocal ? LastSyncHangingPlansLocalToRemote : LastSyncHangingPlansRemoteToLocal).ToUniversalTime());
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -769,7 +773,8 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            var remoteUpdatedEntitiesList = await hangingPlanItemManager.GetUpdatedHangingPlanItemsAsync(LastSyncHangingPlanItemsRemoteToLocal.ToUniversalTime());
+            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
+            var remoteUpdatedEntitiesList = await hangingPlanItemManager.GetUpdatedHangingPlanItemsAsync((LastSyncHangingPlanItemsLocalToRemote > LastSyncHangingPlanItemsRemoteToLocal ? LastSyncHangingPlanItemsLocalToRemote : LastSyncHangingPlanItemsRemoteToLocal).ToUniversalTime());
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;

@@ -106,6 +106,8 @@ namespace SyteLix.Tests
         {
             var sync = new Sync(userKey, backend, local);
             await SyncAll(sync);
+            // Changes in the cloud in the second after a sync count as its own (LocalToRemote time).
+            await Task.Delay(1100);
             var contacts = ContactManager.DefaultManager;
             var newContact = new Contact { Forename = "Grace", Surname = "Hopper" };
             await contacts.SaveTaskAsync(newContact);
@@ -128,21 +130,19 @@ namespace SyteLix.Tests
         }
 
         [Fact]
-        public async Task AClearedArtistAndADeletedDocumentWithoutAFileReachTheCloud()
+        public async Task LocalEditsAfterASyncReachTheCloud()
         {
             var sync = new Sync(userKey, backend, local);
             Execute(backend, "INSERT INTO tblDocument (fiWork, dtSort, dtHyperlink) VALUES (?, ?, ?)", 1, 2, "");
-            // The next sync takes back what this one sent, unless the time it keeps (in whole
-            // seconds) is later; so a second sync a second later, and the local changes after it.
             await SyncAll(sync);
-            await Task.Delay(1100);
-            await SyncAll(sync);
-            Execute(backend, "UPDATE tblWork SET fiArtist = NULL WHERE ID = ?", 1);
+            Execute(backend, "UPDATE tblWork SET dtTitle = ?, fiArtist = NULL WHERE ID = ?", "Neu", 1);
             Execute(backend, "DELETE FROM tblDocument WHERE dtHyperlink = ?", "");
 
             await SyncAll(sync);
 
-            Assert.Null((await WorkManager.DefaultManager.GetAllWorksAsync()).Single(w => w.ClientId == 1).ContactClientId);
+            var work = (await WorkManager.DefaultManager.GetAllWorksAsync()).Single(w => w.ClientId == 1);
+            Assert.Equal("Neu", work.Title);
+            Assert.Null(work.ContactClientId);
             Assert.Single(await DocumentManager.DefaultManager.GetAllDocumentsAsync());
         }
 
