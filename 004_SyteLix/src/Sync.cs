@@ -66,6 +66,15 @@ namespace SyteLix
             ldb.SetSettingValueDate(settingName, value);
         }
 
+        /// <summary>
+        /// The UTC time from which cloud changes are fetched: the later of the two stored times, so
+        /// what the last sync sent up to its LocalToRemote time is not taken back over later local edits.
+        /// </summary>
+        private static DateTime UpdatedSince(DateTime remoteToLocal, DateTime localToRemote)
+        {
+            return (localToRemote > remoteToLocal ? localToRemote : remoteToLocal).ToUniversalTime();
+        }
+
         public async Task UpdateLastSync() { LastSync = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
         private async Task UpdateLastSyncContactsLocalToRemote() { LastSyncContactsLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
         private async Task UpdateLastSyncWorksLocalToRemote() { LastSyncWorksLocalToRemote = (await DateTimeManager.DefaultManager.GetDbServerDateTime()).LocalDateTime.AddSeconds(1); }
@@ -130,8 +139,7 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
-            var remoteUpdatedEntitiesList = await contactManager.GetUpdatedContactsAsync((LastSyncContactsLocalToRemote > LastSyncContactsRemoteToLocal ? LastSyncContactsLocalToRemote : LastSyncContactsRemoteToLocal).ToUniversalTime());
+            var remoteUpdatedEntitiesList = await contactManager.GetUpdatedContactsAsync(UpdatedSince(LastSyncContactsRemoteToLocal, LastSyncContactsLocalToRemote));
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -265,8 +273,7 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
-            var remoteUpdatedEntitiesList = await workManager.GetUpdatedWorksAsync((LastSyncWorksLocalToRemote > LastSyncWorksRemoteToLocal ? LastSyncWorksLocalToRemote : LastSyncWorksRemoteToLocal).ToUniversalTime());
+            var remoteUpdatedEntitiesList = await workManager.GetUpdatedWorksAsync(UpdatedSince(LastSyncWorksRemoteToLocal, LastSyncWorksLocalToRemote));
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -442,8 +449,7 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
-            var remoteUpdatedEntitiesList = await documentManager.GetUpdatedDocumentsAsync((LastSyncDocumentsLocalToRemote > LastSyncDocumentsRemoteToLocal ? LastSyncDocumentsLocalToRemote : LastSyncDocumentsRemoteToLocal).ToUniversalTime());
+            var remoteUpdatedEntitiesList = await documentManager.GetUpdatedDocumentsAsync(UpdatedSince(LastSyncDocumentsRemoteToLocal, LastSyncDocumentsLocalToRemote));
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -622,8 +628,7 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
-            var remoteUpdatedEntitiesList = await manager.GetUpdatedHangingPlansAsync((LastSyncHangingPlansLocalToRemote > LastSyncHangingPlansRemoteToLocal ? LastSyncHangingPlansLocalToRemote : LastSyncHangingPlansRemoteToLocal).ToUniversalTime());
+            var remoteUpdatedEntitiesList = await manager.GetUpdatedHangingPlansAsync(UpdatedSince(LastSyncHangingPlansRemoteToLocal, LastSyncHangingPlansLocalToRemote));
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
@@ -773,8 +778,7 @@ namespace SyteLix
 
             var tempLastSync = await DateTimeManager.DefaultManager.GetDbServerDateTime();
 
-            // What the last sync sent up to its LocalToRemote time is not taken back over later local edits.
-            var remoteUpdatedEntitiesList = await hangingPlanItemManager.GetUpdatedHangingPlanItemsAsync((LastSyncHangingPlanItemsLocalToRemote > LastSyncHangingPlanItemsRemoteToLocal ? LastSyncHangingPlanItemsLocalToRemote : LastSyncHangingPlanItemsRemoteToLocal).ToUniversalTime());
+            var remoteUpdatedEntitiesList = await hangingPlanItemManager.GetUpdatedHangingPlanItemsAsync(UpdatedSince(LastSyncHangingPlanItemsRemoteToLocal, LastSyncHangingPlanItemsLocalToRemote));
             totalCount = remoteUpdatedEntitiesList.Count();
             tempCount = 0;
             lastProgress = 0;
