@@ -151,7 +151,7 @@ Public Class DataUtility
     End Function
 
     Public Shared Function ExecuteInsertUpdate(database As String, queryText As String) As Integer
-        Dim rowCount As Object
+        Dim rowCount As Integer
 
         Using conn As New OleDbConnection(GetConnectionString(database))
             conn.Open()
@@ -166,7 +166,7 @@ Public Class DataUtility
         End Using
 
         ' This is the number of rows affected.
-        Return CInt(rowCount)
+        Return rowCount
     End Function
 
     ''' <summary>

@@ -98,9 +98,7 @@ Public Class DataManager
                 ' Update.
                 AddHandler adt.RowUpdated, New OleDbRowUpdatedEventHandler(AddressOf HandleRowUpdated)
 
-                Dim sqlInsert = "INSERT INTO tblWork (dtDateOfCreation, fiArtist, dtTitle, dtOwnIndex, dtDescription, dtDate, dtCirculation, dtWidth, dtHeight, dtDepth) VALUES (@dtDateOfCreation, @fiArtist, @dtTitle, @dtOwnIndex, @dtDescription, @dtDate, @dtCirculation, @dtWidth, @dtHeight, @dtDepth)"
-
-                cmdInsert.CommandText = sqlInsert
+                cmdInsert.CommandText = "INSERT INTO tblWork (dtDateOfCreation, fiArtist, dtTitle, dtOwnIndex, dtDescription, dtDate, dtCirculation, dtWidth, dtHeight, dtDepth) VALUES (@dtDateOfCreation, @fiArtist, @dtTitle, @dtOwnIndex, @dtDescription, @dtDate, @dtCirculation, @dtWidth, @dtHeight, @dtDepth)"
                 cmdInsert.Connection = _cn
 
                 Dim dateOfCreation As String = String.Empty
@@ -236,7 +234,7 @@ Public Class DataManager
     ''' own connection, so it never joins a transaction begun on _cn.
     ''' </summary>
     Public Sub UpdateWork(ByVal ID As Integer, ByVal dictFields As Dictionary(Of String, Object))
-        Dim signaturBuilder As New StringBuilder("UPDATE tblWork SET ")
+        Dim sqlBuilder As New StringBuilder("UPDATE tblWork SET ")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -252,99 +250,99 @@ Public Class DataManager
                 ' A comma is needed only once a clause exists, and Parameters.Count tracks how
                 ' many clauses were written.
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtDate", OleDbType.Date) With {.Value = If(dtDateVal Is Nothing, DBNull.Value, dtDateVal)})
-                signaturBuilder.Append("dtDate = @dtDate")
+                sqlBuilder.Append("dtDate = @dtDate")
             End If
 
             Dim dateOfCreation As String = String.Empty
             If dictFields.TryGetValue("dtDateOfCreation", dateOfCreation) Then
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtDateOfCreation", OleDbType.WChar) With {.Value = If(dateOfCreation Is Nothing, DBNull.Value, dateOfCreation)})
-                signaturBuilder.Append("dtDateOfCreation = @dtDateOfCreation")
+                sqlBuilder.Append("dtDateOfCreation = @dtDateOfCreation")
             End If
 
             Dim fiArtistVal As System.Nullable(Of Integer)
             If dictFields.TryGetValue("fiArtist", fiArtistVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 ' fiArtist is read as a nullable value so that Nothing clears it. Non-nullable
                 ' fields such as dtWidth turn Nothing into 0.
                 cmd.Parameters.Add(New OleDbParameter("fiArtist", OleDbType.Integer) With {.Value = If(fiArtistVal Is Nothing, DBNull.Value, fiArtistVal)})
-                signaturBuilder.Append("fiArtist = @fiArtist")
+                sqlBuilder.Append("fiArtist = @fiArtist")
             End If
 
             Dim dtTitleVal As String = String.Empty
             If dictFields.TryGetValue("dtTitle", dtTitleVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtTitle", OleDbType.WChar) With {.Value = If(dtTitleVal Is Nothing, DBNull.Value, dtTitleVal)})
-                signaturBuilder.Append("dtTitle = @dtTitle")
+                sqlBuilder.Append("dtTitle = @dtTitle")
             End If
 
             Dim dtDescriptionVal As String = String.Empty
             If dictFields.TryGetValue("dtDescription", dtDescriptionVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtDescription", OleDbType.WChar) With {.Value = If(dtDescriptionVal Is Nothing, DBNull.Value, dtDescriptionVal)})
-                signaturBuilder.Append("dtDescription = @dtDescription")
+                sqlBuilder.Append("dtDescription = @dtDescription")
             End If
 
             Dim dtWidthVal As Decimal
             If dictFields.TryGetValue("dtWidth", dtWidthVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtWidth", dtWidthVal))
-                signaturBuilder.Append("dtWidth = @dtWidth")
+                sqlBuilder.Append("dtWidth = @dtWidth")
             End If
 
             Dim dtHeightVal As Decimal
             If dictFields.TryGetValue("dtHeight", dtHeightVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtHeight", dtHeightVal))
-                signaturBuilder.Append("dtHeight = @dtHeight")
+                sqlBuilder.Append("dtHeight = @dtHeight")
             End If
 
             Dim dtDepthVal As Decimal
             If dictFields.TryGetValue("dtDepth", dtDepthVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtDepth", dtDepthVal))
-                signaturBuilder.Append("dtDepth = @dtDepth")
+                sqlBuilder.Append("dtDepth = @dtDepth")
             End If
 
             ' ID is added last because its placeholder is last in the SQL and OleDb binds
             ' parameters by position.
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
-            signaturBuilder.Append(" WHERE ID = @ID")
+            sqlBuilder.Append(" WHERE ID = @ID")
 
             ' Example with only dtTitle given: UPDATE tblWork SET dtTitle = @dtTitle WHERE ID =
             ' @ID.
-            cmd.CommandText = signaturBuilder.ToString()
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -357,7 +355,7 @@ Public Class DataManager
     ''' Deletes by ID on its own connection. An ID with no row affects nothing and raises no error.
     ''' </summary>
     Public Sub DeleteWork(ByVal ID As Integer)
-        Dim signaturBuilder As New StringBuilder("DELETE FROM tblWork")
+        Dim sqlBuilder As New StringBuilder("DELETE FROM tblWork")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -367,8 +365,8 @@ Public Class DataManager
             }
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
 
-            signaturBuilder.Append(" WHERE ID = @ID")
-            cmd.CommandText = signaturBuilder.ToString()
+            sqlBuilder.Append(" WHERE ID = @ID")
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -432,8 +430,6 @@ Public Class DataManager
     ''' existing attachments.
     ''' </summary>
     Public Sub SaveThumbnailInDocument(documentId As Integer, filePath As String)
-        Dim fileFullPath = filePath
-
         Dim dbe As Microsoft.Office.Interop.Access.Dao.DBEngine = New Microsoft.Office.Interop.Access.Dao.DBEngine()
         Dim dbCurrentDatabase As Microsoft.Office.Interop.Access.Dao.Database = dbe.OpenDatabase(_database)
         ' The database is closed also when the file can't be loaded, which drops the edit.
@@ -451,7 +447,7 @@ Public Class DataManager
                 rr2.AddNew()
 
                 Dim dtThumbFieldDao2 As Microsoft.Office.Interop.Access.Dao.Field2 = rr2.Fields("FileData")
-                dtThumbFieldDao2.LoadFromFile(fileFullPath)
+                dtThumbFieldDao2.LoadFromFile(filePath)
 
                 ' The child record is saved first and the parent record last.
                 rr2.Update()
@@ -470,8 +466,7 @@ Public Class DataManager
     ''' so the caller must open _cn first, and must begin any transaction passed here on it.
     ''' </summary>
     Public Sub UpdateDocumentThumbnail(documentId As Integer, filePath As String, Optional transaction As OleDbTransaction = Nothing)
-        Dim fileName As String = "thumbnail.jpg"
-        Dim fileFullPath As String = $"{filePath}\{fileName}"
+        Dim fileFullPath As String = $"{filePath}\thumbnail.jpg"
 
         Using cmdUpdate As New OleDbCommand()
             If transaction IsNot Nothing Then
@@ -519,9 +514,7 @@ Public Class DataManager
 
                 AddHandler adt.RowUpdated, New OleDbRowUpdatedEventHandler(AddressOf HandleRowUpdated)
 
-                Dim sqlInsert As String = "INSERT INTO tblDocument (dtPicture, fiWork, dtSort, dtDescription, dtWidth, dtHeight, dtHyperlink) VALUES (@dtPicture, @fiWork, @dtSort, @dtDescription, @dtWidth, @dtHeight, @dtHyperlink)"
-
-                cmdInsert.CommandText = sqlInsert
+                cmdInsert.CommandText = "INSERT INTO tblDocument (dtPicture, fiWork, dtSort, dtDescription, dtWidth, dtHeight, dtHyperlink) VALUES (@dtPicture, @fiWork, @dtSort, @dtDescription, @dtWidth, @dtHeight, @dtHyperlink)"
                 cmdInsert.Connection = _cn
 
                 Dim dtPicture As Boolean = True
@@ -579,7 +572,7 @@ Public Class DataManager
     ''' connection.
     ''' </summary>
     Public Sub UpdateDocument(ByVal ID As Integer, ByVal dictFields As Dictionary(Of String, Object))
-        Dim signaturBuilder As New StringBuilder("UPDATE tblDocument SET ")
+        Dim sqlBuilder As New StringBuilder("UPDATE tblDocument SET ")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -592,72 +585,72 @@ Public Class DataManager
             If dictFields.TryGetValue("fiWork", fiWorkVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("fiWork", fiWorkVal))
-                signaturBuilder.Append("fiWork = @fiWork")
+                sqlBuilder.Append("fiWork = @fiWork")
             End If
 
             Dim dtSortVal As Integer
             If dictFields.TryGetValue("dtSort", dtSortVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtSort", dtSortVal))
-                signaturBuilder.Append("dtSort = @dtSort")
+                sqlBuilder.Append("dtSort = @dtSort")
             End If
 
             Dim dtHyperlinkVal As String = String.Empty
             If dictFields.TryGetValue("dtHyperlink", dtHyperlinkVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtHyperlink", OleDbType.VarChar) With {.Value = If(dtHyperlinkVal Is Nothing, DBNull.Value, dtHyperlinkVal)})
-                signaturBuilder.Append("dtHyperlink = @dtHyperlink")
+                sqlBuilder.Append("dtHyperlink = @dtHyperlink")
             End If
 
             Dim dtWidthVal As Decimal
             If dictFields.TryGetValue("dtWidth", dtWidthVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtWidth", CDec(dtWidthVal)))
-                signaturBuilder.Append("dtWidth = @dtWidth")
+                sqlBuilder.Append("dtWidth = @dtWidth")
             End If
 
             Dim dtHeightVal As Decimal
             If dictFields.TryGetValue("dtHeight", dtHeightVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtHeight", CDec(dtHeightVal)))
-                signaturBuilder.Append("dtHeight = @dtHeight")
+                sqlBuilder.Append("dtHeight = @dtHeight")
             End If
 
             Dim dtDescriptionVal As String = String.Empty
             If dictFields.TryGetValue("dtDescription", dtDescriptionVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtDescription", OleDbType.VarChar) With {.Value = If(dtDescriptionVal Is Nothing, DBNull.Value, dtDescriptionVal)})
-                signaturBuilder.Append("dtDescription = @dtDescription")
+                sqlBuilder.Append("dtDescription = @dtDescription")
             End If
 
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
-            signaturBuilder.Append(" WHERE ID = @ID")
+            sqlBuilder.Append(" WHERE ID = @ID")
 
-            cmd.CommandText = signaturBuilder.ToString()
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -667,7 +660,7 @@ Public Class DataManager
     End Sub
 
     Public Sub DeleteDocument(ByVal ID As Integer)
-        Dim signaturBuilder As New StringBuilder("DELETE FROM tblDocument")
+        Dim sqlBuilder As New StringBuilder("DELETE FROM tblDocument")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -677,8 +670,8 @@ Public Class DataManager
             }
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
 
-            signaturBuilder.Append(" WHERE ID = @ID")
-            cmd.CommandText = signaturBuilder.ToString()
+            sqlBuilder.Append(" WHERE ID = @ID")
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -694,7 +687,7 @@ Public Class DataManager
     ''' is required. It uses its own connection.
     ''' </summary>
     Public Sub UpdateHangingPlan(ByVal ID As Integer, ByVal dictFields As Dictionary(Of String, Object))
-        Dim signaturBuilder As New StringBuilder("UPDATE tblHangingPlan SET ")
+        Dim sqlBuilder As New StringBuilder("UPDATE tblHangingPlan SET ")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -706,40 +699,40 @@ Public Class DataManager
             If dictFields.TryGetValue("dtDescription", dtDescriptionVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtDescription", OleDbType.VarChar) With {.Value = If(dtDescriptionVal Is Nothing, DBNull.Value, dtDescriptionVal)})
-                signaturBuilder.Append("dtDescription = @dtDescription")
+                sqlBuilder.Append("dtDescription = @dtDescription")
             End If
 
             Dim dtBackColorIndexVal As Integer
             If dictFields.TryGetValue("dtBackColorIndex", dtBackColorIndexVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtBackColorIndex", dtBackColorIndexVal))
-                signaturBuilder.Append("dtBackColorIndex = @dtBackColorIndex")
+                sqlBuilder.Append("dtBackColorIndex = @dtBackColorIndex")
             End If
 
             Dim dtWallWidthVal As Integer
             If dictFields.TryGetValue("dtWallWidth", dtWallWidthVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtWallWidth", dtWallWidthVal))
-                signaturBuilder.Append("dtWallWidth = @dtWallWidth")
+                sqlBuilder.Append("dtWallWidth = @dtWallWidth")
             End If
 
             Dim dtWallHeightVal As String = String.Empty
             If dictFields.TryGetValue("dtWallHeight", dtWallHeightVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 ' Nothing is stored as an empty string, not as NULL.
@@ -748,57 +741,57 @@ Public Class DataManager
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtWallHeight", dtWallHeightVal))
-                signaturBuilder.Append("dtWallHeight = @dtWallHeight")
+                sqlBuilder.Append("dtWallHeight = @dtWallHeight")
             End If
 
             Dim dtHelplineBluePosXVal As Decimal
             If dictFields.TryGetValue("dtHelplineBluePosX", dtHelplineBluePosXVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtHelplineBluePosX", dtHelplineBluePosXVal))
-                signaturBuilder.Append("dtHelplineBluePosX = @dtHelplineBluePosX")
+                sqlBuilder.Append("dtHelplineBluePosX = @dtHelplineBluePosX")
             End If
 
             Dim dtHelplineBluePosYVal As Decimal
             If dictFields.TryGetValue("dtHelplineBluePosY", dtHelplineBluePosYVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtHelplineBluePosY", dtHelplineBluePosYVal))
-                signaturBuilder.Append("dtHelplineBluePosY = @dtHelplineBluePosY")
+                sqlBuilder.Append("dtHelplineBluePosY = @dtHelplineBluePosY")
             End If
 
             Dim dtHelplineRedPosXVal As Decimal
             If dictFields.TryGetValue("dtHelplineRedPosX", dtHelplineRedPosXVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtHelplineRedPosX", dtHelplineRedPosXVal))
-                signaturBuilder.Append("dtHelplineRedPosX = @dtHelplineRedPosX")
+                sqlBuilder.Append("dtHelplineRedPosX = @dtHelplineRedPosX")
             End If
 
             Dim dtHelplineRedPosYVal As Decimal
             If dictFields.TryGetValue("dtHelplineRedPosY", dtHelplineRedPosYVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtHelplineRedPosY", dtHelplineRedPosYVal))
-                signaturBuilder.Append("dtHelplineRedPosY = @dtHelplineRedPosY")
+                sqlBuilder.Append("dtHelplineRedPosY = @dtHelplineRedPosY")
             End If
 
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
-            signaturBuilder.Append(" WHERE ID = @ID")
+            sqlBuilder.Append(" WHERE ID = @ID")
 
-            cmd.CommandText = signaturBuilder.ToString()
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -808,7 +801,7 @@ Public Class DataManager
     End Sub
 
     Public Sub DeleteHangingPlan(ByVal ID As Integer)
-        Dim signaturBuilder As New StringBuilder("DELETE FROM tblHangingPlan")
+        Dim sqlBuilder As New StringBuilder("DELETE FROM tblHangingPlan")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -818,8 +811,8 @@ Public Class DataManager
             }
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
 
-            signaturBuilder.Append(" WHERE ID = @ID")
-            cmd.CommandText = signaturBuilder.ToString()
+            sqlBuilder.Append(" WHERE ID = @ID")
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -851,9 +844,7 @@ Public Class DataManager
 
                 AddHandler adt.RowUpdated, New OleDbRowUpdatedEventHandler(AddressOf HandleRowUpdated)
 
-                Dim sqlInsert As String = "INSERT INTO tblHangingPlanItem (fiHangingPlan, fiDocument, dtNewWidth, dtNewHeight, dtPosX, dtPosY, dtNote) VALUES (@fiHangingPlan, @fiDocument, @dtNewWidth, @dtNewHeight, @dtPosX, @dtPosY, @dtNote)"
-
-                cmdInsert.CommandText = sqlInsert
+                cmdInsert.CommandText = "INSERT INTO tblHangingPlanItem (fiHangingPlan, fiDocument, dtNewWidth, dtNewHeight, dtPosX, dtPosY, dtNote) VALUES (@fiHangingPlan, @fiDocument, @dtNewWidth, @dtNewHeight, @dtPosX, @dtPosY, @dtNote)"
                 cmdInsert.Connection = _cn
 
                 ' The two link values come from the arguments, not the dictionary, and are copied
@@ -910,7 +901,7 @@ Public Class DataManager
     ''' key is required. It uses its own connection.
     ''' </summary>
     Public Sub UpdateHangingPlanItem(ByVal ID As Integer, ByVal dictFields As Dictionary(Of String, Object))
-        Dim signaturBuilder As New StringBuilder("UPDATE tblHangingPlanItem SET ")
+        Dim sqlBuilder As New StringBuilder("UPDATE tblHangingPlanItem SET ")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -922,83 +913,83 @@ Public Class DataManager
             If dictFields.TryGetValue("fiHangingPlan", fiHangingPlanVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("fiHangingPlan", fiHangingPlanVal))
-                signaturBuilder.Append("fiHangingPlan = @fiHangingPlan")
+                sqlBuilder.Append("fiHangingPlan = @fiHangingPlan")
             End If
 
             Dim fiDocumentVal As Integer
             If dictFields.TryGetValue("fiDocument", fiDocumentVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("fiDocument", fiDocumentVal))
-                signaturBuilder.Append("fiDocument = @fiDocument")
+                sqlBuilder.Append("fiDocument = @fiDocument")
             End If
 
             Dim dtNewWidthVal As Integer
             If dictFields.TryGetValue("dtNewWidth", dtNewWidthVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtNewWidth", dtNewWidthVal))
-                signaturBuilder.Append("dtNewWidth = @dtNewWidth")
+                sqlBuilder.Append("dtNewWidth = @dtNewWidth")
             End If
 
             Dim dtNewHeightVal As Integer
             If dictFields.TryGetValue("dtNewHeight", dtNewHeightVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtNewHeight", dtNewHeightVal))
-                signaturBuilder.Append("dtNewHeight = @dtNewHeight")
+                sqlBuilder.Append("dtNewHeight = @dtNewHeight")
             End If
 
             Dim dtPosXVal As Integer
             If dictFields.TryGetValue("dtPosX", dtPosXVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtPosX", dtPosXVal))
-                signaturBuilder.Append("dtPosX = @dtPosX")
+                sqlBuilder.Append("dtPosX = @dtPosX")
             End If
 
             Dim dtPosYVal As Integer
             If dictFields.TryGetValue("dtPosY", dtPosYVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtPosY", dtPosYVal))
-                signaturBuilder.Append("dtPosY = @dtPosY")
+                sqlBuilder.Append("dtPosY = @dtPosY")
             End If
 
             Dim dtNoteVal As String = String.Empty
             If dictFields.TryGetValue("dtNote", dtNoteVal) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtNote", OleDbType.VarChar) With {.Value = If(dtNoteVal Is Nothing, DBNull.Value, dtNoteVal)})
-                signaturBuilder.Append("dtNote = @dtNote")
+                sqlBuilder.Append("dtNote = @dtNote")
             End If
 
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
-            signaturBuilder.Append(" WHERE ID = @ID")
+            sqlBuilder.Append(" WHERE ID = @ID")
 
-            cmd.CommandText = signaturBuilder.ToString()
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -1008,7 +999,7 @@ Public Class DataManager
     End Sub
 
     Public Sub DeleteHangingPlanItem(ByVal ID As Integer)
-        Dim signaturBuilder As New StringBuilder("DELETE FROM tblHangingPlanItem")
+        Dim sqlBuilder As New StringBuilder("DELETE FROM tblHangingPlanItem")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -1018,8 +1009,8 @@ Public Class DataManager
             }
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
 
-            signaturBuilder.Append(" WHERE ID = @ID")
-            cmd.CommandText = signaturBuilder.ToString()
+            sqlBuilder.Append(" WHERE ID = @ID")
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -1049,9 +1040,7 @@ Public Class DataManager
 
                 AddHandler adt.RowUpdated, New OleDbRowUpdatedEventHandler(AddressOf HandleRowUpdated)
 
-                Dim sqlInsert As String = "INSERT INTO tblContact (dtForename, dtSurname) VALUES (@dtForename, @dtSurname)"
-
-                cmdInsert.CommandText = sqlInsert
+                cmdInsert.CommandText = "INSERT INTO tblContact (dtForename, dtSurname) VALUES (@dtForename, @dtSurname)"
                 cmdInsert.Connection = _cn
 
                 ' One string serves as the dictionary key, the parameter name and the source
@@ -1068,15 +1057,15 @@ Public Class DataManager
 
                 adt.InsertCommand = cmdInsert
 
-                Dim tblWork As New DataTable()
-                adt.Fill(tblWork)
-                Dim drNew As DataRow = tblWork.NewRow()
+                Dim tblContact As New DataTable()
+                adt.Fill(tblContact)
+                Dim drNew As DataRow = tblContact.NewRow()
 
                 drNew("dtForename") = dtForenameValue
                 drNew("dtSurname") = dtSurnameValue
 
-                tblWork.Rows.Add(drNew)
-                adt.Update(tblWork)
+                tblContact.Rows.Add(drNew)
+                adt.Update(tblContact)
 
                 cId = drNew("ID")
             End Using
@@ -1090,7 +1079,7 @@ Public Class DataManager
     ''' with Nothing writes NULL.
     ''' </summary>
     Public Sub UpdateContact(ByVal ID As Integer, ByVal dictFields As Dictionary(Of String, Object))
-        Dim signaturBuilder As New StringBuilder("UPDATE tblContact SET ")
+        Dim sqlBuilder As New StringBuilder("UPDATE tblContact SET ")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -1102,28 +1091,28 @@ Public Class DataManager
             If dictFields.TryGetValue("dtForename", dtForename) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtForename", OleDbType.WChar) With {.Value = If(dtForename Is Nothing, DBNull.Value, dtForename)})
-                signaturBuilder.Append("dtForename = @dtForename")
+                sqlBuilder.Append("dtForename = @dtForename")
             End If
 
             Dim dtSurname As String = String.Empty
             If dictFields.TryGetValue("dtSurname", dtSurname) Then
 
                 If (cmd.Parameters.Count > 0) Then
-                    signaturBuilder.Append(", ")
+                    sqlBuilder.Append(", ")
                 End If
 
                 cmd.Parameters.Add(New OleDbParameter("dtSurname", OleDbType.WChar) With {.Value = If(dtSurname Is Nothing, DBNull.Value, dtSurname)})
-                signaturBuilder.Append("dtSurname = @dtSurname")
+                sqlBuilder.Append("dtSurname = @dtSurname")
             End If
 
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
-            signaturBuilder.Append(" WHERE ID = @ID")
+            sqlBuilder.Append(" WHERE ID = @ID")
 
-            cmd.CommandText = signaturBuilder.ToString()
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -1133,7 +1122,7 @@ Public Class DataManager
     End Sub
 
     Public Sub DeleteContact(ByVal ID As Integer)
-        Dim signaturBuilder As New StringBuilder("DELETE FROM tblContact")
+        Dim sqlBuilder As New StringBuilder("DELETE FROM tblContact")
 
         Using cn As New OleDbConnection(DataUtility.GetConnectionString(_database))
             cn.Open()
@@ -1143,8 +1132,8 @@ Public Class DataManager
             }
             cmd.Parameters.Add(New OleDbParameter("ID", ID))
 
-            signaturBuilder.Append(" WHERE ID = @ID")
-            cmd.CommandText = signaturBuilder.ToString()
+            sqlBuilder.Append(" WHERE ID = @ID")
+            cmd.CommandText = sqlBuilder.ToString()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()

@@ -175,8 +175,6 @@ Namespace Data.Frontend
 
             End If
             Dim version As Double = CDbl(strOldVersion)
-
-            Dim newVersion As Double = CLng("1.012")
         End Sub
 
         Public Sub UpdateReportData()
@@ -652,9 +650,8 @@ Namespace Data.Frontend
                 Using command = New OleDbCommand()
                     connection.Open()
                     command.Connection = connection
-                    Dim reader As OleDbDataReader = Nothing
                     command.CommandText = "SELECT ID, dtPath FROM z_tblPathToOfficeTemplate1"
-                    reader = CType(Await command.ExecuteReaderAsync(), OleDbDataReader)
+                    Dim reader = CType(Await command.ExecuteReaderAsync(), OleDbDataReader)
 
                     While Await reader.ReadAsync()
                         ' The ID read here is the key handed to RestoreBLOB to pick the dtTemplate
