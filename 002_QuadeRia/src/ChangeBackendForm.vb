@@ -12,7 +12,7 @@ Public Class ChangeBackendForm
       My.Settings.BackendDb = LinkBackendDatabase1.BackendDatabase
       My.Settings.Save()
       MessageBox.Show(e.Message, Me.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
-      CheckBackedGUIDAndLastPath()
+      CheckBackendGUIDAndLastPath()
       Me.DialogResult = Windows.Forms.DialogResult.OK
       Me.Close()
     Catch ex As Exception

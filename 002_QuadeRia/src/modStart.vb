@@ -83,9 +83,7 @@ Module modStart
     ''' Checks if the back end database is linked with the front end database.
     ''' </summary>
     Public Function CheckBackendDb(ByVal linkWithFrontend As Boolean) As Boolean
-        Dim startPath As String = IO.Path.GetDirectoryName(Application.ExecutablePath)
-
-        Dim backendJson As String = DefaultBackendDbFullPath
+        Dim defaultBackendDb As String = DefaultBackendDbFullPath
 
         Dim backendDatabasePath As String
         '
@@ -115,19 +113,19 @@ Module modStart
 
             Select Case MessageBox.Show( _
                         String.Format(Translate("Möchten Sie als Werkverzeichnis die Standarddatenbank ""{0}"" verwenden?" & vbNewLine & vbNewLine & _
-                                      "Klicken Sie auf Nein, wenn Sie ein anderes Werkverzeichnis auswählen möchten."), backendJson), Application.ProductName, _
+                                      "Klicken Sie auf Nein, wenn Sie ein anderes Werkverzeichnis auswählen möchten."), defaultBackendDb), Application.ProductName, _
                        MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
                 Case DialogResult.Yes
                     ' the user wants to use the default database
-                    My.Settings.BackendDb = backendJson
+                    My.Settings.BackendDb = defaultBackendDb
                     My.Settings.Save()
                     Using mgr = New Frontend.DataManager(My.Settings.FrontendDb)
                         ' Create local link
-                        mgr.LinkBackend(backendJson)
+                        mgr.LinkBackend(defaultBackendDb)
                         TraceHelper.WriteTrace(
                             String.Format("CheckBackendDb: linked frontend {0} to backend {1}", _
-                                          My.Settings.FrontendDb, backendJson))
+                                          My.Settings.FrontendDb, defaultBackendDb))
                     End Using
                     Return True
 
@@ -136,7 +134,7 @@ Module modStart
                     '
                     Using ldb = New LocalDb(LocalDbFullPath)
                         ' The default path is stored in the local db before the chooser opens.
-                        ldb.InsertLastBackend(backendJson)
+                        ldb.InsertLastBackend(defaultBackendDb)
                     End Using
 
                     ChangeBackendForm.Text = Translate("Wählen Sie die Werkverzeichnisdatenbank aus")
@@ -317,7 +315,7 @@ Module modStart
     ''' <summary>
     ''' Check GUID of the backend database and assigns a new one if there is none.
     ''' </summary>
-    Public Sub CheckBackedGUIDAndLastPath()
+    Public Sub CheckBackendGUIDAndLastPath()
         Dim backendGuid As String = DataUtility.GetBackendGUID(My.Settings.BackendDb)
         Dim lastPath As String = DataUtility.GetBackendLastPath(My.Settings.BackendDb)
 
@@ -583,7 +581,7 @@ Module modStart
 
         ' This runs after the licence and update steps and works on My.Settings.BackendDb as
         ' stored at this point.
-        CheckBackedGUIDAndLastPath()
+        CheckBackendGUIDAndLastPath()
 
 
         ' check if the report templates are saved as blobs

@@ -59,7 +59,7 @@ Public Class StartTests
         Dim backend = MakeDb(Path.Combine(_folder, "quararexb.accdb"), "backend")
         MySettings.Default.BackendDb = backend
 
-        CheckBackedGUIDAndLastPath()
+        CheckBackendGUIDAndLastPath()
         Assert.True(Guid.TryParse(DataUtility.GetBackendGUID(backend), Nothing))
         Assert.Equal(backend, DataUtility.GetBackendLastPath(backend))
     End Sub
