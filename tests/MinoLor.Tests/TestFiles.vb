@@ -5,7 +5,7 @@ Imports Mono.Data.Sqlite
 ''' </summary>
 Friend Module TestFiles
 
-    Friend ReadOnly DataFolder As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_QuadeRia", "src", "Data"))
+    Friend ReadOnly DataFolder As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "src", "QuadeRia", "Data"))
 
     Friend Function NewFolder() As String
         Dim folder = Path.Combine(Path.GetTempPath(), "MinoLor.Tests", Guid.NewGuid().ToString("N"))

@@ -16,7 +16,7 @@ namespace SyteLix.Tests
 {
     public class SyncTests
     {
-        static readonly string DataFolder = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_QuadeRia", "src", "Data"));
+        static readonly string DataFolder = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "src", "QuadeRia", "Data"));
         readonly string folder = Path.Combine(Path.GetTempPath(), "SyteLix.Tests", Guid.NewGuid().ToString("N"));
         readonly string backend, local;
         readonly string userKey = "4711";
