@@ -86,18 +86,18 @@ namespace Quararex.Azure
             {
                 //Page Size is 50 in easy tables
                 var allItems = new List<Document>();
-                var by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId).IncludeTotalCount().ToEnumerableAsync();
+                var items = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId).IncludeTotalCount().ToEnumerableAsync();
 
-                long ct = (by as IQueryResultEnumerable<Document>).TotalCount;
+                long ct = (items as IQueryResultEnumerable<Document>).TotalCount;
                 double totalPages = Math.Ceiling(ct / (double)50);
 
-                allItems.AddRange(by);
+                allItems.AddRange(items);
 
                 for (int page = 2; page <= totalPages; page++)
                 {
-                    by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId).Skip((page - 1) * 50).ToEnumerableAsync();
+                    items = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId).Skip((page - 1) * 50).ToEnumerableAsync();
 
-                    allItems.AddRange(by);
+                    allItems.AddRange(items);
                 }
 
                 return allItems;
@@ -118,18 +118,18 @@ namespace Quararex.Azure
             {
                 //Page Size is 50 in easy tables
                 var allItems = new List<Document>();
-                var by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().IncludeTotalCount().ToEnumerableAsync();
+                var items = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().IncludeTotalCount().ToEnumerableAsync();
 
-                long ct = (by as IQueryResultEnumerable<Document>).TotalCount;
+                long ct = (items as IQueryResultEnumerable<Document>).TotalCount;
                 double totalPages = Math.Ceiling(ct / (double)50);
 
-                allItems.AddRange(by);
+                allItems.AddRange(items);
 
                 for (int page = 2; page <= totalPages; page++)
                 {
-                    by = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().Skip((page - 1) * 50).ToEnumerableAsync();
+                    items = await this.documentTable.Where(e => e.UserKey == UserKey && e.BackendId == BackendId && e.UpdatedAt >= fromLastSync).IncludeDeleted().Skip((page - 1) * 50).ToEnumerableAsync();
 
-                    allItems.AddRange(by);
+                    allItems.AddRange(items);
                 }
 
                 return allItems;

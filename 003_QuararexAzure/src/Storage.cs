@@ -105,9 +105,7 @@ namespace Quararex.Azure
             CloudStorageAccount account = this.GetStorageAccount();
 
             // Blobクライアント作成
-            var blobClient = account.CreateCloudBlobClient();
-
-            return blobClient;
+            return account.CreateCloudBlobClient();
         }
 
         /// <summary>

@@ -7,7 +7,7 @@ namespace Quararex.Azure
     public class TodoItem
     {
         string id;
-        string name;
+        string text;
         bool done;
 
         [JsonProperty(PropertyName = "id")]
@@ -20,8 +20,8 @@ namespace Quararex.Azure
         [JsonProperty(PropertyName = "text")]
         public string Text
         {
-            get { return name; }
-            set { name = value; }
+            get { return text; }
+            set { text = value; }
         }
 
         [JsonProperty(PropertyName = "complete")]
