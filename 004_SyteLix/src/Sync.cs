@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Text;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Data;
@@ -35,17 +34,17 @@ namespace SyteLix
         public string HyperlinkBase { get { return Path.Combine(Path.GetDirectoryName(BackendDb), "HyperlinkBase"); } }
         public Storage CloudStorage { get; set; }
 
-        public DateTime LastSync { get { return GetLastSync("LastSync"); } private set { SetLastSync("LastSync", value); } }
-        public DateTime LastSyncContactsRemoteToLocal { get { return GetLastSync("LastSyncContactsRemoteToLocal"); } private set { SetLastSync("LastSyncContactsRemoteToLocal", value); } }
-        public DateTime LastSyncContactsLocalToRemote { get { return GetLastSync("LastSyncContactsLocalToRemote"); } private set { SetLastSync("LastSyncContactsLocalToRemote", value); } }
-        public DateTime LastSyncWorksRemoteToLocal { get { return GetLastSync("LastSyncWorksRemoteToLocal"); } private set { SetLastSync("LastSyncWorksRemoteToLocal", value); } }
-        public DateTime LastSyncWorksLocalToRemote { get { return GetLastSync("LastSyncWorksLocalToRemote"); } private set { SetLastSync("LastSyncWorksLocalToRemote", value); } }
-        public DateTime LastSyncDocumentsRemoteToLocal { get { return GetLastSync("LastSyncDocumentsRemoteToLocal"); } private set { SetLastSync("LastSyncDocumentsRemoteToLocal", value); } }
-        public DateTime LastSyncDocumentsLocalToRemote { get { return GetLastSync("LastSyncDocumentsLocalToRemote"); } private set { SetLastSync("LastSyncDocumentsLocalToRemote", value); } }
-        public DateTime LastSyncHangingPlansRemoteToLocal { get { return GetLastSync("LastSyncHangingPlansRemoteToLocal"); } private set { SetLastSync("LastSyncHangingPlansRemoteToLocal", value); } }
-        public DateTime LastSyncHangingPlansLocalToRemote { get { return GetLastSync("LastSyncHangingPlansLocalToRemote"); } private set { SetLastSync("LastSyncHangingPlansLocalToRemote", value); } }
-        public DateTime LastSyncHangingPlanItemsRemoteToLocal { get { return GetLastSync("LastSyncHangingPlanItemsRemoteToLocal"); } private set { SetLastSync("LastSyncHangingPlanItemsRemoteToLocal", value); } }
-        public DateTime LastSyncHangingPlanItemsLocalToRemote { get { return GetLastSync("LastSyncHangingPlanItemsLocalToRemote"); } private set { SetLastSync("LastSyncHangingPlanItemsLocalToRemote", value); } }
+        public DateTime LastSync { get { return GetLastSync(SettingNames.LS_LASTSYNC); } private set { SetLastSync(SettingNames.LS_LASTSYNC, value); } }
+        public DateTime LastSyncContactsRemoteToLocal { get { return GetLastSync(SettingNames.LS_LASTSYNC_CONTACTS_REMOTETOLOCAL); } private set { SetLastSync(SettingNames.LS_LASTSYNC_CONTACTS_REMOTETOLOCAL, value); } }
+        public DateTime LastSyncContactsLocalToRemote { get { return GetLastSync(SettingNames.LS_LASTSYNC_CONTACTS_LOCALTOREMOTE); } private set { SetLastSync(SettingNames.LS_LASTSYNC_CONTACTS_LOCALTOREMOTE, value); } }
+        public DateTime LastSyncWorksRemoteToLocal { get { return GetLastSync(SettingNames.LS_LASTSYNC_WORKS_REMOTETOLOCAL); } private set { SetLastSync(SettingNames.LS_LASTSYNC_WORKS_REMOTETOLOCAL, value); } }
+        public DateTime LastSyncWorksLocalToRemote { get { return GetLastSync(SettingNames.LS_LASTSYNC_WORKS_LOCALTOREMOTE); } private set { SetLastSync(SettingNames.LS_LASTSYNC_WORKS_LOCALTOREMOTE, value); } }
+        public DateTime LastSyncDocumentsRemoteToLocal { get { return GetLastSync(SettingNames.LS_LASTSYNC_DOCUMENTS_REMOTETOLOCAL); } private set { SetLastSync(SettingNames.LS_LASTSYNC_DOCUMENTS_REMOTETOLOCAL, value); } }
+        public DateTime LastSyncDocumentsLocalToRemote { get { return GetLastSync(SettingNames.LS_LASTSYNC_DOCUMENTS_LOCALTOREMOTE); } private set { SetLastSync(SettingNames.LS_LASTSYNC_DOCUMENTS_LOCALTOREMOTE, value); } }
+        public DateTime LastSyncHangingPlansRemoteToLocal { get { return GetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANS_REMOTETOLOCAL); } private set { SetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANS_REMOTETOLOCAL, value); } }
+        public DateTime LastSyncHangingPlansLocalToRemote { get { return GetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANS_LOCALTOREMOTE); } private set { SetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANS_LOCALTOREMOTE, value); } }
+        public DateTime LastSyncHangingPlanItemsRemoteToLocal { get { return GetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANITEMS_REMOTETOLOCAL); } private set { SetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANITEMS_REMOTETOLOCAL, value); } }
+        public DateTime LastSyncHangingPlanItemsLocalToRemote { get { return GetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANITEMS_LOCALTOREMOTE); } private set { SetLastSync(SettingNames.LS_LASTSYNC_HANGINGPLANITEMS_LOCALTOREMOTE, value); } }
 
         private DateTime GetLastSync(string settingName)
         {
@@ -92,37 +91,27 @@ namespace SyteLix
 
         private DataTable GetLocalContacts()
         {
-            StringBuilder SQLSyncContacts = new StringBuilder();
-            SQLSyncContacts.Append("select ID, dtForename, dtSurname from tblContact");
-            return DataUtility.ExecuteSelect(BackendDb, SQLSyncContacts.ToString());
+            return DataUtility.ExecuteSelect(BackendDb, "select ID, dtForename, dtSurname from tblContact");
         }
 
         private DataTable GetLocalWorks()
         {
-            StringBuilder SQLSyncWorks = new StringBuilder();
-            SQLSyncWorks.Append("select ID, dtDate, fiArtist, dtDateOfCreation, dtTitle, dtDescription, dtWidth, dtHeight, dtDepth from tblWork");
-            return DataUtility.ExecuteSelect(BackendDb, SQLSyncWorks.ToString());
+            return DataUtility.ExecuteSelect(BackendDb, "select ID, dtDate, fiArtist, dtDateOfCreation, dtTitle, dtDescription, dtWidth, dtHeight, dtDepth from tblWork");
         }
 
         private DataTable GetLocalDocuments()
         {
-            StringBuilder SQLSyncDocuments = new StringBuilder();
-            SQLSyncDocuments.Append("select ID, fiWork, dtHyperlink, dtSort, dtDescription, dtWidth, dtHeight from tblDocument where fiWork IS NOT NULL");
-            return DataUtility.ExecuteSelect(BackendDb, SQLSyncDocuments.ToString());
+            return DataUtility.ExecuteSelect(BackendDb, "select ID, fiWork, dtHyperlink, dtSort, dtDescription, dtWidth, dtHeight from tblDocument where fiWork IS NOT NULL");
         }
 
         private DataTable GetLocalHangingPlans()
         {
-            StringBuilder SQLSyncHangingPlans = new StringBuilder();
-            SQLSyncHangingPlans.Append("select ID, dtDescription, dtBackColorIndex, dtWallWidth, dtWallHeight, dtHelplineBluePosX, dtHelplineBluePosY, dtHelplineRedPosX, dtHelplineRedPosY from tblHangingPlan");
-            return DataUtility.ExecuteSelect(BackendDb, SQLSyncHangingPlans.ToString());
+            return DataUtility.ExecuteSelect(BackendDb, "select ID, dtDescription, dtBackColorIndex, dtWallWidth, dtWallHeight, dtHelplineBluePosX, dtHelplineBluePosY, dtHelplineRedPosX, dtHelplineRedPosY from tblHangingPlan");
         }
 
         private DataTable GetLocalHangingPlanItems()
         {
-            StringBuilder SQLSyncHangingPlanItems = new StringBuilder();
-            SQLSyncHangingPlanItems.Append("select ID, fiHangingPlan, fiDocument, dtNewWidth, dtNewHeight, dtPosX, dtPosY, dtNote from tblHangingPlanItem");
-            return DataUtility.ExecuteSelect(BackendDb, SQLSyncHangingPlanItems.ToString());
+            return DataUtility.ExecuteSelect(BackendDb, "select ID, fiHangingPlan, fiDocument, dtNewWidth, dtNewHeight, dtPosX, dtPosY, dtNote from tblHangingPlanItem");
         }
 
         public async Task SyncContactsAsync(IProgress<int> progress, CancellationToken ct)
@@ -181,10 +170,10 @@ namespace SyteLix
 
                 if (progress != null)
                 {
-                    int currProgress = (int)(tempCount * 100 / totalCount);
+                    int currProgress = tempCount * 100 / totalCount;
                     if (currProgress > lastProgress)
                     {
-                        progress.Report((int)(tempCount * 100 / totalCount));
+                        progress.Report(currProgress);
                         lastProgress = currProgress;
                     }
                 }
@@ -241,10 +230,10 @@ namespace SyteLix
 
                     if (progress != null)
                     {
-                        int currProgress = (int)(tempCount * 100 / totalCount);
+                        int currProgress = tempCount * 100 / totalCount;
                         if (currProgress > lastProgress)
                         {
-                            progress.Report((int)(tempCount * 100 / totalCount));
+                            progress.Report(currProgress);
                             lastProgress = currProgress;
                         }
                     }
@@ -328,10 +317,10 @@ namespace SyteLix
 
                 if (progress != null)
                 {
-                    int currProgress = (int)(tempCount * 100 / totalCount);
+                    int currProgress = tempCount * 100 / totalCount;
                     if (currProgress > lastProgress)
                     {
-                        progress.Report((int)(tempCount * 100 / totalCount));
+                        progress.Report(currProgress);
                         lastProgress = currProgress;
                     }
                 }
@@ -414,10 +403,10 @@ namespace SyteLix
 
                     if (progress != null)
                     {
-                        int currProgress = (int)(tempCount * 100 / totalCount);
+                        int currProgress = tempCount * 100 / totalCount;
                         if (currProgress > lastProgress)
                         {
-                            progress.Report((int)(tempCount * 100 / totalCount));
+                            progress.Report(currProgress);
                             lastProgress = currProgress;
                         }
                     }
@@ -509,10 +498,10 @@ namespace SyteLix
 
                 if (progress != null)
                 {
-                    int currProgress = (int)(tempCount * 100 / totalCount);
+                    int currProgress = tempCount * 100 / totalCount;
                     if (currProgress > lastProgress)
                     {
-                        progress.Report((int)(tempCount * 100 / totalCount));
+                        progress.Report(currProgress);
                         lastProgress = currProgress;
                     }
                 }
@@ -599,10 +588,10 @@ namespace SyteLix
 
                     if (progress != null)
                     {
-                        int currProgress = (int)(tempCount * 100 / totalCount);
+                        int currProgress = tempCount * 100 / totalCount;
                         if (currProgress > lastProgress)
                         {
-                            progress.Report((int)(tempCount * 100 / totalCount));
+                            progress.Report(currProgress);
                             lastProgress = currProgress;
                         }
                     }
@@ -661,10 +650,10 @@ namespace SyteLix
 
                 if (progress != null)
                 {
-                    int currProgress = (int)(tempCount * 100 / totalCount);
+                    int currProgress = tempCount * 100 / totalCount;
                     if (currProgress > lastProgress)
                     {
-                        progress.Report((int)(tempCount * 100 / totalCount));
+                        progress.Report(currProgress);
                         lastProgress = currProgress;
                     }
                 }
@@ -743,10 +732,10 @@ namespace SyteLix
 
                     if (progress != null)
                     {
-                        int currProgress = (int)(tempCount * 100 / totalCount);
+                        int currProgress = tempCount * 100 / totalCount;
                         if (currProgress > lastProgress)
                         {
-                            progress.Report((int)(tempCount * 100 / totalCount));
+                            progress.Report(currProgress);
                             lastProgress = currProgress;
                         }
                     }
@@ -822,10 +811,10 @@ namespace SyteLix
 
                 if (progress != null)
                 {
-                    int currProgress = (int)(tempCount * 100 / totalCount);
+                    int currProgress = tempCount * 100 / totalCount;
                     if (currProgress > lastProgress)
                     {
-                        progress.Report((int)(tempCount * 100 / totalCount));
+                        progress.Report(currProgress);
                         lastProgress = currProgress;
                     }
                 }
@@ -901,10 +890,10 @@ namespace SyteLix
 
                     if (progress != null)
                     {
-                        int currProgress = (int)(tempCount * 100 / totalCount);
+                        int currProgress = tempCount * 100 / totalCount;
                         if (currProgress > lastProgress)
                         {
-                            progress.Report((int)(tempCount * 100 / totalCount));
+                            progress.Report(currProgress);
                             lastProgress = currProgress;
                         }
                     }
