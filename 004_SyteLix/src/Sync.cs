@@ -388,7 +388,7 @@ namespace SyteLix
                         remoteEntity.Date = dtDate;
                         if (remoteEntity.ContactClientId != fiArtist)
                         {
-                            remoteEntity.ContactId = fiArtist.HasValue ? (await ContactManager.DefaultManager.GetContactByClienIdAsync(fiArtist.Value))?.Id : null;
+                            remoteEntity.ContactId = fiArtist.HasValue ? (await ContactManager.DefaultManager.GetContactByClientIdAsync(fiArtist.Value))?.Id : null;
                             remoteEntity.ContactClientId = fiArtist;
                         }
                         remoteEntity.DateOfCreation = dtDateOfCreation;
@@ -550,7 +550,7 @@ namespace SyteLix
                     if (remoteEntity == null)
                     {
                         syncEntity = true;
-                        remoteEntity = new Document() { ClientId = ID, WorkId = (await workManager.GetWorkByClienIdAsync(fiWork)).Id };
+                        remoteEntity = new Document() { ClientId = ID, WorkId = (await workManager.GetWorkByClientIdAsync(fiWork)).Id };
                     }
                     else 
                     {

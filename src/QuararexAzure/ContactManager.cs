@@ -78,7 +78,7 @@ namespace Quararex.Azure
             catch (Exception) { throw; }
         }
 
-        public async Task<Contact> GetContactByClienIdAsync(int clientId)
+        public async Task<Contact> GetContactByClientIdAsync(int clientId)
         {
             try
             {

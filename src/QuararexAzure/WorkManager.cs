@@ -84,7 +84,7 @@ namespace Quararex.Azure
             }
         }
 
-        public async Task<Work> GetWorkByClienIdAsync(int clientId)
+        public async Task<Work> GetWorkByClientIdAsync(int clientId)
         {
             try
             {

@@ -35,7 +35,7 @@ namespace QuararexAzure.Tests
             await manager.SaveTaskAsync(contact);
 
             Assert.Equal("Lovelace", (await manager.GetContactAsync(contact.Id)).Surname);
-            Assert.Equal(contact.Id, (await manager.GetContactByClienIdAsync(7)).Id);
+            Assert.Equal(contact.Id, (await manager.GetContactByClientIdAsync(7)).Id);
             Assert.Single(await manager.GetContactsAsync());
             Assert.Single(await manager.GetUpdatedContactsAsync(before));
             Assert.Empty(await manager.GetUpdatedContactsAsync(DateTime.UtcNow.AddMinutes(1)));
@@ -61,7 +61,7 @@ namespace QuararexAzure.Tests
             Assert.Equal(120, (await manager.GetUpdatedWorksAsync(before)).Count);
             Assert.Equal(50, (await manager.GetWorksByContactIdAsync("c")).Count());
 
-            var work = await manager.GetWorkByClienIdAsync(99);
+            var work = await manager.GetWorkByClientIdAsync(99);
             var version = work.Version;
             work.Title = "changed";
             await manager.SaveTaskAsync(work);
